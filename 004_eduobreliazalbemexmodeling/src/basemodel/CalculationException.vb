@@ -1,0 +1,18 @@
+Namespace basemodel
+''' <summary>
+''' Calculation branch of MulticorpException. NoIntersectionException derives from it.
+''' </summary>
+<Serializable> _
+Public Class CalculationException
+    Inherits MulticorpException
+    Public Sub New()
+
+    End Sub
+    Public Sub New(ByVal message As String)
+        MyBase.New(message)
+    End Sub
+    Public Sub New(ByVal message As String, ByVal inner As Exception)
+        MyBase.New(message, inner)
+    End Sub
+End Class
+End Namespace

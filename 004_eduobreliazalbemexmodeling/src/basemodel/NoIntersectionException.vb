@@ -1,0 +1,18 @@
+Namespace basemodel
+''' <summary>
+''' A CalculationException, so catching CalculationException covers it too.
+''' </summary>
+<Serializable> _
+Public Class NoIntersectionException
+    Inherits CalculationException
+    Public Sub New()
+
+    End Sub
+    Public Sub New(ByVal message As String)
+        MyBase.New(message)
+    End Sub
+    Public Sub New(ByVal message As String, ByVal inner As Exception)
+        MyBase.New(message, inner)
+    End Sub
+End Class
+End Namespace

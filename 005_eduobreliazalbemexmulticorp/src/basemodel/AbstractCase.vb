@@ -1,0 +1,517 @@
+#Region " Imports "
+
+Imports System.Diagnostics.Trace
+Imports System.IO
+Imports edu.obrelia.zalbemex.multicorp.basemodel
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.component
+Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.modeling.observer
+Imports edu.obrelia.zalbemex.modeling.param
+Imports edu.obrelia.zalbemex.modeling.test
+Imports edu.obrelia.zalbemex.modeling.ui.util
+Imports edu.obrelia.zalbemex.multicorp.core
+Imports edu.obrelia.zalbemex.multicorp.linetopography
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
+
+#End Region
+
+Namespace basemodel
+
+#Region " AbstractCase class "
+
+    '*********************************************************************
+    ''' <summary>
+    ''' Base model of model
+    ''' </summary>
+    '*********************************************************************
+    <Serializable()> Public MustInherit Class AbstractCase
+        Inherits AggregateModel
+
+        ''' <summary>
+        ''' Wraps the shared current-instance counter kept on AbstractModel. Every instance of every
+        ''' model type changes the same value.
+        ''' </summary>
+        Private Property setInstancesCurrentCount() As Integer
+            Get
+                setInstancesCurrentCount = AbstractModel.mInstancesCurrentCount
+            End Get
+            Set(ByVal Value As Integer)
+                AbstractModel.mInstancesCurrentCount = Value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Runs once for the type, before the first instance or shared member is used.
+        ''' </summary>
+        Shared Sub New()
+            MODEL_ACTION = -1
+        End Sub
+
+#Region "Properties & their getter/setter"
+        ''' <summary>
+        ''' True only when the corrosion type is not TLC and the simulation type is a single run.
+        ''' Both are compared by their string values.
+        ''' </summary>
+        Public Function isLocalizedCorrosionPossible() As Boolean
+            If Me.getParameter(NameList.CORROSION_TYPE).getStringValue.Equals(NameList.TLC_CORROSION) Then Return False
+            If Not Me.getParameter(NameList.SIMU_TYPE).getStringValue.Equals(NameList.SINGLE_RUN) Then Return False
+            Return True
+        End Function
+
+#End Region
+
+        ''' <summary>
+        ''' The only rule checked is that corrosion type 2 allows flow types 0, 3 or 4. For example,
+        ''' corrosion 2 with flow 1 gives False. Any other corrosion type is always consistent.
+        ''' </summary>
+        Public Overrides Function areOptionsConsistent() As Boolean
+            Dim corr_type As Integer = Me.getParameter(NameList.CORROSION_TYPE).getIntegerValue
+            Dim flow_type As Integer = Me.getParameter(NameList.FLOW_TYPE).getIntegerValue
+            Dim simu_type As Integer = Me.getParameter(NameList.SIMU_TYPE).getIntegerValue
+
+            Dim ret As Boolean = True
+            If corr_type = 2 And flow_type <> 0 And flow_type <> 3 And flow_type <> 4 Then
+                ret = False
+            End If
+            Return ret
+        End Function
+
+#Region "Initialization methods"
+
+        ''' <summary>
+        ''' getModelType is overridable and is called during construction, so a derived override
+        ''' runs before the derived constructor body has set its own fields.
+        ''' </summary>
+        Public Sub New()
+            MyBase.New()
+            isInstanceDisposed = False
+            useDefaultValues = True
+            mInstanceIndex = 0
+            Trace.WriteLine(getClassName())
+            mModelName = getModelType()
+
+            mFileManager = New InputFileManager
+
+            ' The absolute count is never decremented here, so the first case gets index 1 and
+            ' each later one a higher index, even after others are disposed.
+            AbstractModel.mInstancesAbsoluteCount = AbstractModel.mInstancesAbsoluteCount + 1
+            mInstanceIndex = AbstractModel.mInstancesAbsoluteCount
+            setInstancesCurrentCount = setInstancesCurrentCount + 1
+        End Sub
+
+        Public Overrides Function getModelType() As String
+            Return NameList.MODEL_TYPE_CORROSION_CASE
+        End Function
+
+        ''' <summary>
+        ''' Assign corrosion type to this model and set parameters related to the selected corrosion type to be visible.
+        ''' The default type is condensation.
+        ''' </summary>
+        ''' <param name="corrosionType"></param>
+        ''' <remarks></remarks>
+        Public Overrides Sub selectCorrosionType(ByVal corrosionType As Integer)
+            ' The range is checked before anything changes, so a rejected value leaves the
+            ' parameter as it was.
+            If corrosionType < 0 Or corrosionType > 2 Then Throw New Exception("Corrosion type must be within [0,2]")
+
+            ' The value is stored before the hook runs, so listeners read the new type.
+            Me.getParameter(NameList.CORROSION_TYPE).setValue(corrosionType, True, True)
+
+            ' notify listeners of corrosion type change
+            onCorrosionTypeChanged()
+        End Sub
+
+        Public Sub clear()
+            CorrosionResult.clear()
+        End Sub
+
+        ''' <summary>
+        ''' Every exception is traced and swallowed. Callers never see a failure, and a cancelled
+        ''' dialog writes nothing.
+        ''' </summary>
+        Public Overrides Sub generateCaseFile()
+            Try
+                Dim saveDialog As New System.Windows.Forms.SaveFileDialog
+                Dim caseFile As FileStream = Nothing
+                Dim caseFileSw As StreamWriter = Nothing
+
+                ' open a save dialog for user to check where to save the case file
+                saveDialog.Filter = NameList.FILTER_MULTICORP_CASE
+                saveDialog.FilterIndex = 0
+                saveDialog.RestoreDirectory = True
+                saveDialog.CheckFileExists = False
+                saveDialog.CheckPathExists = True
+                saveDialog.OverwritePrompt = True
+                saveDialog.Title = NameList.CASE_CREATE_TITLE
+                If saveDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                    ' FileMode.Create truncates an existing file. OverwritePrompt has already
+                    ' asked the user about that.
+                    caseFile = File.Open(saveDialog.FileName, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
+                    caseFileSw = New StreamWriter(CType(caseFile, Stream))
+                    caseFileSw.AutoFlush = True
+                    ' Dispatched through getCorrosionCase, which returns Me here but is
+                    ' overridable.
+                    getCorrosionCase().writeCaseFile(caseFileSw)
+                    caseFileSw.Close()
+                    Trace.WriteLine("Case file was generated successfully and saved at " + saveDialog.FileName, TraceEventType.Information.ToString)
+                End If
+            Catch caseFileEx As Exception
+                Trace.WriteLine("Failed to generate a case fileDetails: " + caseFileEx.Message + vbCrLf + "StackTrace: " + caseFileEx.StackTrace, TraceEventType.Error.ToString)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Writes only the header. An override that skips MyBase.writeCaseFile produces a file
+        ''' without it.
+        ''' </summary>
+        Public Overrides Sub writeCaseFile(ByRef caseFileStream As StreamWriter)
+            writeCaseFileHeader(caseFileStream)
+            ' Add sub routines to derived classes to write case file with simulation models' parameters.
+        End Sub
+
+        Public Overrides Sub save(ByVal inTemp As Boolean, ByVal saveAs As Boolean, Optional ByVal newFileName As String = "")
+            If isModified() Then
+                Dim siLanguage As Integer = CInt(DataController.getSettingValueByName(NameList.LANGUAGE))
+                siLanguage = CInt(Me.getParameter(NameList.CASE_LANGUAGE).getValue)
+                ' The case language parameter is used as an index into LANGUAGE_OPTIONS, so a
+                ' value outside that array throws.
+                language = NameList.LANGUAGE_OPTIONS(siLanguage)
+                ' The modified flag is cleared only after saveXmlTemp returns. If it throws, the
+                ' case stays modified and the next save writes again.
+                fileManager.saveXmlTemp(generateInputXMLDoc(), "")
+                setModified(False)
+                Trace.WriteLine("Saved " + ModelName + " successfully to file " + fileManager.CaseName + NameList.MULTICORP_ARCHIVE_FILE_EXT, TraceEventType.Information.ToString)
+            Else
+                Trace.WriteLine("The " + ModelName + " has already been saved to file " + fileManager.CaseName + NameList.MULTICORP_ARCHIVE_FILE_EXT, TraceEventType.Information.ToString)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Every header line starts with "#", and a blank line separates the header from the body.
+        ''' The user name and local time make two outputs of the same case differ.
+        ''' </summary>
+        Public Sub writeCaseFileHeader(ByVal caseFileStream As StreamWriter)
+            Dim version = New MulticorpVersion()
+            caseFileStream.WriteLine("# MULTICORP " & version.MinorVersion)
+            caseFileStream.WriteLine("# Case File format of MULTICORP 5: " & fileManager.CaseName)
+            caseFileStream.WriteLine("# Input file name: " & fileManager.InputFilePath)
+            caseFileStream.WriteLine("# Author: " + Environment.UserName)
+            caseFileStream.WriteLine("# Date and time: " & Date.Now.ToLocalTime.ToString + ", " + TimeZoneInfo.Local.ToString)
+            caseFileStream.WriteLine("")
+        End Sub
+
+#End Region
+
+        ''' <summary>
+        ''' These hooks do nothing in the base class, so derived cases decide what each one builds
+        ''' or notifies.
+        ''' </summary>
+        Public Overridable Sub useCompositionModel(ByVal useEmptyModel As Boolean)
+        End Sub
+
+        Public Overridable Sub useCondensation(ByVal corrosionType As Integer, ByVal useEmptyModel As Boolean)
+        End Sub
+
+        Public Overridable Sub selectSimulationType(ByVal simulationType As Integer, ByVal useEmptyModel As Boolean)
+        End Sub
+
+        Public Overridable Sub onCorrosionTypeChanged()
+        End Sub
+
+        Public Overridable Sub onFlowTypeChanged()
+        End Sub
+
+        Public Overridable Sub onSimulationTypeChanged()
+        End Sub
+
+
+#Region "Key method of model"
+
+        ''' <summary>
+        ''' Returns Nothing for any name not listed, including the alias names that setModel
+        ''' accepts.
+        ''' </summary>
+        Public Overrides Function getModel(ByVal modelName As String) As AbstractModel
+            Select Case modelName
+                Case NameList.MODEL_NAME_COMPOSITION
+                    Return mCompositionModel
+                Case NameList.MODEL_NAME_FLOW_MODEL
+                    Return mFlowModel
+                Case NameList.MODEL_NAME_CORROSION_MODEL
+                    Return mCorrosionModel
+                Case NameList.MODEL_NAME_LOCALIZED_CORROSION
+                    Return mLocCorrModel
+                Case NameList.MODEL_NAME_CONDENSATION
+                    Return mCondensationModel
+                Case NameList.MODEL_NAME_PIPELINE
+                    Return mPipelineModel
+                Case NameList.MODEL_NAME_CORROSION_RESULT
+                    Return mCorrosionResult
+                Case NameList.MODEL_NAME_POURBAIX_MODEL
+                    Return mPourbaixModel
+                Case NameList.MODEL_NAME_SLICE_MODEL
+                    Return mSliceModel
+            End Select
+            Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' MODEL_NAME_CORROSION_RESULT has no case here, so that slot keeps its model. Unknown
+        ''' names change nothing.
+        ''' </summary>
+        Public Overrides Sub clearModel(ByVal modelName As String)
+            Select Case modelName
+                Case NameList.MODEL_NAME_COMPOSITION
+                    mCompositionModel = Nothing
+                Case NameList.MODEL_NAME_FLOW_MODEL
+                    mFlowModel = Nothing
+                Case NameList.MODEL_NAME_CORROSION_MODEL,
+                     NameList.BATCH_RUN,
+                     NameList.SINGLE_RUN,
+                     NameList.MODEL_NAME_TOPCORP
+                    mCorrosionModel = Nothing
+                Case NameList.MODEL_NAME_LOCALIZED_CORROSION
+                    mLocCorrModel = Nothing
+                Case NameList.MODEL_NAME_CONDENSATION
+                    mCondensationModel = Nothing
+                Case NameList.MODEL_NAME_PIPELINE
+                    mPipelineModel = Nothing
+                Case NameList.MODEL_NAME_POURBAIX_MODEL
+                    mPourbaixModel = Nothing
+                Case NameList.MODEL_NAME_SLICE_MODEL
+                    mSliceModel = Nothing
+            End Select
+        End Sub
+
+        ''' <summary>
+        ''' Several names share one slot: both flow names fill mFlowModel, and BATCH_RUN, SINGLE_RUN
+        ''' and MODEL_NAME_TOPCORP fill mCorrosionModel. getModel answers only to the MODEL_NAME_*
+        ''' keys. A model of the wrong type throws InvalidCastException, and an unknown name is
+        ''' ignored.
+        ''' </summary>
+        Public Overrides Sub setModel(ByVal modelName As String, ByVal model As AbstractModel)
+            Select Case modelName
+                Case NameList.MODEL_NAME_COMPOSITION
+                    mCompositionModel = model
+                Case NameList.MODEL_NAME_FLOW_MODEL, NameList.MODEL_NAME_OIL_WATER_WW_FLOW
+                    mFlowModel = CType(model, FlowModel)
+                Case NameList.MODEL_NAME_CORROSION_MODEL,
+                     NameList.BATCH_RUN,
+                     NameList.SINGLE_RUN,
+                     NameList.MODEL_NAME_TOPCORP
+                    mCorrosionModel = CType(model, CorrosionModel)
+                Case NameList.MODEL_NAME_LOCALIZED_CORROSION
+                    mLocCorrModel = CType(model, CorrosionModel)
+                Case NameList.MODEL_NAME_CONDENSATION
+                    mCondensationModel = model
+                Case NameList.MODEL_NAME_PIPELINE
+                    mPipelineModel = CType(model, PipeLine)
+                Case NameList.MODEL_NAME_CORROSION_RESULT
+                    mCorrosionResult = CType(model, CorrosionResult)
+                Case NameList.MODEL_NAME_POURBAIX_MODEL
+                    mPourbaixModel = model
+                Case NameList.MODEL_NAME_SLICE_MODEL
+                    mSliceModel = model
+            End Select
+        End Sub
+
+        Public Overrides Function getCorrosionCase() As AggregateModel
+            Return Me
+        End Function
+
+#End Region
+
+#Region " Corrosion and simulation type handling "
+
+
+#Region "functions related to corrosion type"
+
+        ''' <summary>
+        ''' Throws InvalidCastException if the corrosion type parameter is not an OptionParameter.
+        ''' </summary>
+        Public Function getCorrosionType() As Integer
+            Return CType(Me.getParameter(NameList.CORROSION_TYPE), OptionParameter).getOptionIndex
+        End Function
+
+        ''' <summary>
+        ''' Type 0 and unknown types return False at once, without checking the pipeline. Type 1
+        ''' needs composition and flow, and type 2 needs only condensation. Both also need the
+        ''' pipeline.
+        ''' </summary>
+        Public Overrides Function readyForLineModel() As Boolean
+            Dim ret As Boolean = False
+
+            Select Case Me.getParameter(NameList.CORROSION_TYPE).getIntegerValue
+                Case 0 ' UNDEFINED
+                    Return False
+                Case 1 ' General corrosion - no condensation
+                    ' And, not AndAlso, so every isPrereqDone call runs even after one returns
+                    ' False.
+                    ret = isPrereqDone(getModel(NameList.MODEL_NAME_COMPOSITION)) And _
+                        isPrereqDone(getModel(NameList.MODEL_NAME_FLOW_MODEL))
+                Case 2 ' Condensation
+                    ret = isPrereqDone(getModel(NameList.MODEL_NAME_CONDENSATION))
+                Case Else
+                    Return False
+            End Select
+            ret = ret And isPrereqDone(getModel(NameList.MODEL_NAME_PIPELINE))
+
+            Return ret
+        End Function
+
+        ''' <summary>
+        ''' Returns quietly when there is no listener list. Listeners that are not
+        ''' CorrosionTypeListener are skipped.
+        ''' </summary>
+        Private Sub notifyCorrosionTypeListeners()
+            If mModelListener Is Nothing Then Return
+            For Each listener As IListener In mModelListener
+                If TypeOf listener Is CorrosionTypeListener Then
+                    CType(listener, CorrosionTypeListener).onCorrosionTypeChanged()
+                End If
+            Next
+        End Sub
+
+#End Region
+
+#Region "handle simulation type"
+
+        ''' <summary>
+        ''' Returns quietly when there is no listener list. Listeners that are not
+        ''' SimulationTypeListener are skipped.
+        ''' </summary>
+        Private Sub notifySimulationTypeListeners()
+            If mModelListener Is Nothing Then Return
+            For Each listener As IListener In mModelListener
+                If TypeOf listener Is SimulationTypeListener Then
+                    CType(listener, SimulationTypeListener).onSimulationTypeChanged()
+                End If
+            Next
+        End Sub
+
+#End Region
+
+#End Region
+
+        ''' <summary>
+        ''' All three sub-models must be set, or this throws NullReferenceException. The
+        ''' condensation model is not reset.
+        ''' </summary>
+        Public Overrides Sub resetModel()
+            mCompositionModel.resetModel()
+            mFlowModel.resetModel()
+            mCorrosionModel.resetModel()
+        End Sub
+
+        ''' <summary>
+        ''' Composition and flow are required and always run in this order. Condensation runs last,
+        ''' and only when present.
+        ''' </summary>
+        Public Overridable Sub preCalculate()
+            Write("Start calculation of combined models.", TraceEventType.Start.ToString)
+            mCompositionModel.doCalculation()
+            mFlowModel.doCalculation()
+            If mCondensationModel IsNot Nothing Then
+                mCondensationModel.doCalculation()
+            End If
+            Write("Finish calculation of combined models.", TraceEventType.Stop.ToString)
+        End Sub
+
+        Public Sub collectVaryingParameters(mDoubleParamGroupList As List(Of ParamGroup))
+        End Sub
+
+        Public Function isTLCSelected() As Boolean
+            Return CType(Me.getParameter(NameList.CORROSION_TYPE), OptionParameter).CurrentOption = 2
+        End Function
+
+        Public Function isCO2Selected() As Boolean
+            Return CType(Me.getParameter(NameList.CORROSION_TYPE), OptionParameter).CurrentOption = 3
+        End Function
+
+        Public Function hasCondensationModel() As Boolean
+            Return (mCondensationModel IsNot Nothing)
+        End Function
+
+        ''' <summary>
+        ''' mCurrentSection must be set first. Its inclination and diameter are copied into the case
+        ''' parameters.
+        ''' </summary>
+        Public Sub updateSection()
+            Me.getParameter(NameList.SECTION_INCLINATION).setValue(mCurrentSection.getInclination(), True, True)
+            Me.getParameter(NameList.SECTION_DIAMETER).setValue(mCurrentSection.getDiameter(), True, True)
+        End Sub
+
+        Private Sub doAutoCalculate(ByRef model As AbstractModel)
+            ' And, not AndAlso, so areSubProcsDone runs even when model is Nothing.
+            If model IsNot Nothing And areSubProcsDone() Then
+                model.autoCalculate()
+            End If
+        End Sub
+    End Class
+
+#End Region
+
+#Region "EmptyComposition model for Co2 in case condensation is not selected"
+
+    Partial Public Class EmptyComposition
+        Inherits ChemistryModel
+
+        Public Overrides Sub setupParamsDependency()
+            ' Both gas contents are tied to total pressure, so they depend on that parameter.
+            CType(getParameter(NameList.CO2_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.H2S_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+        End Sub
+
+        ''' <summary>
+        ''' NaN carries through any arithmetic and makes every comparison False, so a caller cannot
+        ''' mistake it for a real constant.
+        ''' </summary>
+        Public Overrides Function getK_CO2_ca() As Double
+            Return Double.NaN
+        End Function
+        ''' <summary>
+        ''' The parent argument is not used. The clone is attached to the case this model belongs
+        ''' to.
+        ''' </summary>
+        Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
+            Dim theCase As AbstractCase = CType(getCorrosionCase(), AbstractCase)
+            Return (New EmptyComposition(theCase))
+        End Function
+    End Class
+
+#End Region
+
+#Region "EmptyFlow_Model for Co2 in case condensation is not selected"
+
+    Partial Public Class EmptyGasLiquidFlow
+        Inherits FlowModel
+
+        Public Overrides Function getFlowType() As Integer
+            Return 99
+        End Function
+
+        Public Overrides Function IsLogScale() As Boolean
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Returns NaN instead of a number, so any sum that includes it is also NaN.
+        ''' </summary>
+        Public Overrides Function calcPressureDrop() As Double
+            Return Double.NaN
+        End Function
+        ''' <summary>
+        ''' The parent argument is not used. The clone is attached to this model's case.
+        ''' </summary>
+        Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
+            Dim owner As AbstractCase = CType(getCorrosionCase(), AbstractCase)
+            Return New EmptyGasLiquidFlow(owner)
+        End Function
+
+    End Class
+
+#End Region
+
+End Namespace
