@@ -271,6 +271,9 @@ Public Class CompositionModel
         End If
     End Sub
 
+    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements ParameterValueChangeListener.markOutOfSoftLimits
+    End Sub
+
     ' Calculates FeCO3 saturation level (Equation from thesis (Page21), Original Source: Plummer and Busenberg units: Ksp (M/L), temperature (K))
     Private Function getFeCO3SaturationLevel() As Double
         Dim caseTemperature As Double = DirectCast(mCorrosionCase, AbstractModel).getParameter(TEMPERATURE).getDoubleValue

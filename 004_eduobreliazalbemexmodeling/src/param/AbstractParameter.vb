@@ -575,7 +575,7 @@ Public MustInherit Class AbstractParameter
     ''' the intended notification is for this parameter to calculate
     ''' and broadcast the result from calculation to other associated parameters
     ''' </summary>
-    Public Overridable Sub notifyListeners(ByVal msg As String)
+    Public Overridable Sub notifyListeners(ByVal msg As String) Implements INotifier.notifyListeners
         If mValueChangeListeners IsNot Nothing Then
             For Each vl As IListener In mValueChangeListeners
                 If TypeOf (vl) Is ParameterValueChangeListener Then
@@ -618,7 +618,7 @@ Public MustInherit Class AbstractParameter
         End If
     End Sub
 
-    Public Overridable Sub registerListener(ByVal vl As IListener)
+    Public Overridable Sub registerListener(ByVal vl As IListener) Implements INotifier.registerListener
         If mValueChangeListeners Is Nothing Then
             mValueChangeListeners = New List(Of IListener)
         End If
@@ -627,7 +627,7 @@ Public MustInherit Class AbstractParameter
         If Not mValueChangeListeners.Contains(vl) Then mValueChangeListeners.Add(vl)
     End Sub
 
-    Public Overridable Sub removeListener(ByVal vl As IListener)
+    Public Overridable Sub removeListener(ByVal vl As IListener) Implements INotifier.removeListener
         If mValueChangeListeners IsNot Nothing Then
             mValueChangeListeners.Remove(vl)
         End If

@@ -230,7 +230,7 @@ Namespace basemodel
         notifyStateListeners()
     End Sub
 
-    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String)
+    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements observer.ParameterValueChangeListener.markOutOfSoftLimits
     End Sub
 
     ''' <summary>

@@ -15,7 +15,7 @@ Namespace condensation
     <Serializable()> _
     Public MustInherit Class AbstractCondensationModel
         Inherits AbstractModel
-        Implements FlowTypeChangeListener
+        Implements FlowTypeChangeListener, OptionChangeListener
 
         ''' <summary>
         ''' This constructor to be used to construct the mosule for manual input cases
