@@ -1075,5 +1075,29 @@ Public Class NameList
         Public Shared Url As String = "https://www.fabrikam.example/web/software"
     End Class
 
+    ' Names the code uses from another version (free flow, free composition, freecorp, transient /
+    ' steady-state analysis, simulation engine) and the default settings file beside this assembly.
+    Public Shared APP_DIR_DEFAULT_SETTINGS_FILE As String = System.IO.Path.GetDirectoryName(GetType(NameList).Assembly.Location) & "\MulticorpProperties.xml"
+    Public Shared SHOW_LESS As String = "Show Less"
+    Public Shared SIMULATION_ENGINE As String = "Simulation Engine"
+    Public Shared OPT_CONDENSED_WATER As String = OPT_PH_PURE_WATER
+    Public Shared MODEL_NAME_FREECORP As String = "FreecorpModel"
+    Public Shared MODEL_NAME_FREECORP_STEADY_STATE As String = "FreecorpSteadyStateModel"
+    Public Shared MODEL_NAME_FREE_COMPOSITION As String = "FreeComposition"
+    Public Shared MODEL_NAME_FREE_FLOW_MODEL As String = "FreeFlowModel"
+    Public Shared MODEL_NAME_STEADYSTATE_MODEL_RESULT As String = "Steady State Model Result"
+    Public Shared TRANSIENT_ANALYSIS As String = "Transient Analysis"
+    Public Shared STEADY_STATE_ANALYSIS As String = "Steady State Analysis"
+    Public Shared STEADYSTATE_OPTION_NODE_IRON_DISSOLUTION As String = "Iron Dissolution"
+    Public Shared STEADYSTATE_OPTION_NODE_HPLUS_REDUCTION As String = "H+ Reduction"
+    Public Shared STEADYSTATE_OPTION_NODE_H2O_REDUCTION As String = "H2O Reduction"
+    Public Shared STEADYSTATE_OPTION_NODE_H2CO3_REDUCTION As String = "H2CO3 Reduction"
+    Public Shared STEADYSTATE_OPTION_NODE_H2S_REDUCTION As String = "H2S Reduction"
+    Public Shared STEADYSTATE_OPTION_NODE_O2_REDUCTION As String = "O2 Reduction"
+    Public Shared STEADYSTATE_OPTION_NODE_HAC_REDUCTION As String = "HAc Reduction"
+    Public Shared STEADYSTATE_OPTION_NODE_NET_ANODIC_CURVE As String = "Net Anodic Curve"
+    Public Shared STEADYSTATE_OPTION_NODE_NET_CATHODIC_CURVE As String = "Net Cathodic Curve"
+    Public Shared STEADYSTATE_OPTION_NODE_SWEEP_CURVE As String = "Sweep Curve"
+
 End Class
 End Namespace

@@ -23,8 +23,8 @@ Public Class XmlDataConnect
         Return xDoc
     End Function
     Public Sub Write(data As Object, path As String) Implements globalresources.IDataConnect.Write
-        ' data must be an XDocument, or this conversion fails.
-        Dim xDoc As XDocument = data
+        ' data must be an XDocument or a DataSet (the settings), or this conversion fails.
+        Dim xDoc As XDocument = If(TypeOf data Is DataSet, XDocument.Parse(CType(data, DataSet).GetXml()), data)
         xDoc.Save(path)
     End Sub
 
