@@ -67,31 +67,31 @@ Public Class Workbook
         Using w = XmlWriter.Create(CStr(Filename), settings)
             w.WriteStartDocument()
             w.WriteProcessingInstruction("mso-application", "progid=""Excel.Sheet""")
-            w.WriteStartElement("Workbook", ns)
+            w.WriteStartElement("", "Workbook", ns)
             w.WriteAttributeString("xmlns", "ss", Nothing, ns)
-            w.WriteStartElement("Styles", ns)
+            w.WriteStartElement("", "Styles", ns)
             For i = 0 To styles.Count - 1
-                w.WriteStartElement("Style", ns)
-                w.WriteAttributeString("ID", ns, "s" & i)
-                w.WriteAttributeString("Name", ns, styles(i))
+                w.WriteStartElement("", "Style", ns)
+                w.WriteAttributeString("ss", "ID", ns, "s" & i)
+                w.WriteAttributeString("ss", "Name", ns, styles(i))
                 If styles(i).StartsWith("Heading") Then
                     ' Built-in heading styles: bold, 15 pt (Heading 1), 13 pt (Heading 2), else 11 pt.
-                    w.WriteStartElement("Font", ns)
-                    w.WriteAttributeString("Bold", ns, "1")
-                    w.WriteAttributeString("Size", ns, If(styles(i).EndsWith("1"), "15", If(styles(i).EndsWith("2"), "13", "11")))
+                    w.WriteStartElement("", "Font", ns)
+                    w.WriteAttributeString("ss", "Bold", ns, "1")
+                    w.WriteAttributeString("ss", "Size", ns, If(styles(i).EndsWith("1"), "15", If(styles(i).EndsWith("2"), "13", "11")))
                     w.WriteEndElement()
                 End If
                 w.WriteEndElement()
             Next
             w.WriteEndElement()
             For Each s As Worksheet In Worksheets.mSheets
-                w.WriteStartElement("Worksheet", ns)
-                w.WriteAttributeString("Name", ns, s.Name)
-                w.WriteStartElement("Table", ns)
+                w.WriteStartElement("", "Worksheet", ns)
+                w.WriteAttributeString("ss", "Name", ns, s.Name)
+                w.WriteStartElement("", "Table", ns)
                 For Each c In s.mWidths
-                    w.WriteStartElement("Column", ns)
-                    w.WriteAttributeString("Index", ns, c.Key.ToString())
-                    w.WriteAttributeString("Width", ns, c.Value.ToString(CultureInfo.InvariantCulture))
+                    w.WriteStartElement("", "Column", ns)
+                    w.WriteAttributeString("ss", "Index", ns, c.Key.ToString())
+                    w.WriteAttributeString("ss", "Width", ns, c.Value.ToString(CultureInfo.InvariantCulture))
                     w.WriteEndElement()
                 Next
                 Dim keys As New SortedSet(Of Long)(s.mValues.Keys)
@@ -101,27 +101,27 @@ Public Class Workbook
                     Dim r = CInt(k \ Worksheet.MaxCols), col = CInt(k Mod Worksheet.MaxCols)
                     If r <> lastRow Then
                         If lastRow >= 0 Then w.WriteEndElement()
-                        w.WriteStartElement("Row", ns)
-                        w.WriteAttributeString("Index", ns, r.ToString())
+                        w.WriteStartElement("", "Row", ns)
+                        w.WriteAttributeString("ss", "Index", ns, r.ToString())
                         lastRow = r
                     End If
-                    w.WriteStartElement("Cell", ns)
-                    w.WriteAttributeString("Index", ns, col.ToString())
-                    If s.mStyles.ContainsKey(k) Then w.WriteAttributeString("StyleID", ns, "s" & styles.IndexOf(s.mStyles(k)))
+                    w.WriteStartElement("", "Cell", ns)
+                    w.WriteAttributeString("ss", "Index", ns, col.ToString())
+                    If s.mStyles.ContainsKey(k) Then w.WriteAttributeString("ss", "StyleID", ns, "s" & styles.IndexOf(s.mStyles(k)))
                     Dim v As Object = Nothing
                     If s.mValues.TryGetValue(k, v) Then
-                        w.WriteStartElement("Data", ns)
+                        w.WriteStartElement("", "Data", ns)
                         If TypeOf v Is Boolean Then
-                            w.WriteAttributeString("Type", ns, "Boolean")
+                            w.WriteAttributeString("ss", "Type", ns, "Boolean")
                             w.WriteString(If(CBool(v), "1", "0"))
                         ElseIf TypeOf v Is Date Then
-                            w.WriteAttributeString("Type", ns, "DateTime")
+                            w.WriteAttributeString("ss", "Type", ns, "DateTime")
                             w.WriteString(CDate(v).ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture))
                         ElseIf TypeOf v Is IConvertible AndAlso Not TypeOf v Is String AndAlso Not TypeOf v Is Char Then
-                            w.WriteAttributeString("Type", ns, "Number")
+                            w.WriteAttributeString("ss", "Type", ns, "Number")
                             w.WriteString(Convert.ToDouble(v).ToString("R", CultureInfo.InvariantCulture))
                         Else
-                            w.WriteAttributeString("Type", ns, "String")
+                            w.WriteAttributeString("ss", "Type", ns, "String")
                             w.WriteString(v.ToString())
                         End If
                         w.WriteEndElement()
