@@ -30,11 +30,11 @@ Namespace basemodel
         End Property
 
 
-        Public Function getCultureInfo() As Globalization.CultureInfo
-            Dim lc As Globalization.CultureInfo = Nothing
+        Public Function getCultureInfo() As System.Globalization.CultureInfo
+            Dim lc As System.Globalization.CultureInfo = Nothing
             ' Uses the language field read by readLanguage. The CultureInfo constructor throws if
             ' that name is Nothing or not a known culture.
-            lc = New Globalization.CultureInfo(language)
+            lc = New System.Globalization.CultureInfo(language)
             Return lc
         End Function
         Public Sub setLanguage(ByRef name As String)
