@@ -631,11 +631,11 @@ Public MustInherit Class AbstractModel
         Return mIsModified
     End Function
 
-    ''' <summary>A change also marks the owning case, which is what gets saved.</summary>
+    ''' <summary>A change also marks the owners up to the case, which is what gets saved.</summary>
     Public Sub setModified(ByVal modified As Boolean)
         mIsModified = modified
-        Dim cc As AggregateModel = getCorrosionCase()
-        If modified AndAlso cc IsNot Nothing AndAlso cc IsNot Me Then cc.setModified(True)
+        Dim owner As AbstractModel = If(mParent, mCorrosionCase)
+        If modified AndAlso owner IsNot Nothing AndAlso owner IsNot Me Then owner.setModified(True)
     End Sub
 #End Region
 
