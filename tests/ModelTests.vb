@@ -1,5 +1,7 @@
 Imports System.Xml.Linq
+Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.modeling.globalresources.settings
 Imports edu.obrelia.zalbemex.modeling.observer
 Imports edu.obrelia.zalbemex.modeling.param
@@ -14,6 +16,17 @@ Public Class ModelTests
             Values.Add(sender.getStringValue())
         End Sub
         Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements ParameterValueChangeListener.markOutOfSoftLimits
+        End Sub
+    End Class
+
+    ''' <summary>Hands loadSettings a small settings document instead of the user's file.</summary>
+    Private Class SettingsText
+        Implements IDataConnect
+        Public Function Read(ByVal path As String) As Object Implements IDataConnect.Read
+            Return XDocument.Parse("<MulticorpProperties><ParamGroup name='Settings'><Parameter className='edu.obrelia.zalbemex.modeling.param.OptionParameter' name='Language' options='LANGUAGE_OPTIONS' currentSelection='0'/>" &
+                "<ParamGroup name='Colors'><Parameter " & StringParam & " name='Trace BG Color' currentValue='red'/></ParamGroup></ParamGroup></MulticorpProperties>")
+        End Function
+        Public Sub Write(ByVal data As Object, ByVal path As String) Implements IDataConnect.Write
         End Sub
     End Class
 
@@ -54,6 +67,14 @@ Public Class ModelTests
 
         Assert.Equal("13Cr", opened.getParameter("Pipe", "Steel").getStringValue())
         Assert.Equal("South", opened.getParameter("Owner").getStringValue())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreBuiltFromTheSettingsDataAndTheLanguageFollowsTheCulture()
+        DataController.setupUnitSystem()
+        DataController.loadSettings(New SettingsText)
+        Assert.Equal("red", DataController.getSettingValueByName("Colors", "Trace BG Color"))
+        Assert.Equal(Globalization.CultureInfo.CurrentCulture.Name, DataController.getCultureInfo().Name)
     End Sub
 
 End Class
