@@ -17,6 +17,11 @@ Public Class MulticorpRunner
 
     End Sub
 
-
+    ''' <summary>
+    ''' Program start: sets up units, language and settings.
+    ''' </summary>
+    Public Shared Sub Main(ByVal args As String())
+        initialize()
+    End Sub
 
 End Class

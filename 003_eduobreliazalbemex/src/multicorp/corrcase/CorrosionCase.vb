@@ -439,9 +439,9 @@ Public Class CorrosionCase
             End If
 
             ' The corrosion factory takes the corrosion type as an argument. For simulation option
-            ' 3 the corrosion model is therefore rebuilt; other options keep the existing model
-            ' and only re-listen above.
-            If getParameter(NameList.SIMU_TYPE).getIntegerValue = 3 Then
+            ' 1 (point model) the corrosion model is therefore rebuilt; other options keep the
+            ' existing model and only re-listen above.
+            If getParameter(NameList.SIMU_TYPE).getIntegerValue = 1 Then
                 onSimulationTypeChanged()
             End If
 
@@ -856,7 +856,7 @@ Public Class CorrosionCase
                 End If
 
                 '-- Create pipe line model
-                If (getParameter(NameList.SIMU_TYPE).getIntegerValue = 5) Then
+                If (getParameter(NameList.SIMU_TYPE).getIntegerValue = 3) Then
                     If mPipelineModel Is Nothing Then
                         Dim pipeLineFactory As PipeLineFactory = AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.PIPELINE)
                         mPipelineModel = pipeLineFactory.createModel(Me)
@@ -937,7 +937,7 @@ Public Class CorrosionCase
         Select Case getParameter(NameList.FLOW_TYPE).getIntegerValue
             Case 0
                 Return Nothing
-            Case 5
+            Case 1
                 Return ProtoManager.getProtoManager.getModel(NameList.MODEL_NAME_SINGLE_PHASE_FLOW)
             Case 3
                 Return ProtoManager.getProtoManager.getModel(NameList.MODEL_NAME_GAS_LIQUID_MODEL)
@@ -995,11 +995,11 @@ Public Class CorrosionCase
                 Select Case getParameter(NameList.SIMU_TYPE).getIntegerValue
                     Case 0
                         Return Nothing
-                    Case 3
+                    Case 1
                         Return New SinglePointModelResult(Me)
-                    Case 4
+                    Case 2
                         Return New MultiplexModelResult(Me)
-                    Case 5
+                    Case 3
                         Return New LineModelResult(Me)
                     Case Else
                         Return Nothing

@@ -44,8 +44,8 @@ Namespace multicorp.factory
 #Region "Region of Private Method"
 
         ''' <summary>
-        ''' Codes are 1 free flow, 2 gas-liquid, 3 three-phase, 4 single-phase and 5 liquid-liquid.
-        ''' A code of 0, or any code outside 1 to 5, gives Nothing.
+        ''' Codes follow NameList.FLOW_TYPE_OPTIONS: 1 single-phase, 2 liquid-liquid, 3 gas-liquid and
+        ''' 4 three-phase. 5 (free flow, another version) is not offered. Any other code gives Nothing.
         ''' </summary>
         Private Function genFlowModelByType(ByVal flowType As Integer) As basemodel.FlowModel
 
@@ -54,23 +54,23 @@ Namespace multicorp.factory
                 Case 0
                     Return Nothing
 
-                Case 4
+                Case 1
 
                     Return prototype.ProtoManager.getProtoManager().getModel(NameList.MODEL_NAME_SINGLE_PHASE_FLOW)
 
 
-                Case 2
+                Case 3
 
                     Return prototype.ProtoManager.getProtoManager().getModel(NameList.MODEL_NAME_GAS_LIQUID_MODEL)
-                Case 5
+                Case 2
                     Return prototype.ProtoManager.getProtoManager().getModel(NameList.MODEL_NAME_LIQUID_LIQUID_MODEL)
 
 
-                Case 3
+                Case 4
 
                     Return prototype.ProtoManager.getProtoManager().getModel(NameList.MODEL_NAME_THREE_PHASE_FLOW)
 
-                Case 1
+                Case 5
                     Return prototype.ProtoManager.getProtoManager().getModel(NameList.MODEL_NAME_FREE_FLOW_MODEL)
                 Case Else
                     Return Nothing

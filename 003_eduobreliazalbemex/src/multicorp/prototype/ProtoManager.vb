@@ -126,7 +126,14 @@ Namespace multicorp.prototype
         End Function
 
         Private Function getModelByName(ByVal modelname As String) As AbstractModel
-
+            ' A concrete model class bears its model's name; it is looked up in the loaded assemblies.
+            For Each ass As Assembly In AppDomain.CurrentDomain.GetAssemblies()
+                If ass.IsDynamic Then Continue For
+                For Each t As Type In ass.GetExportedTypes()
+                    If t.Name = modelname AndAlso Not t.IsAbstract AndAlso GetType(AbstractModel).IsAssignableFrom(t) Then Return Activator.CreateInstance(t)
+                Next
+            Next
+            Return Nothing
         End Function
 
 
