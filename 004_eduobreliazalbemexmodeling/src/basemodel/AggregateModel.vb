@@ -10,6 +10,8 @@ Namespace basemodel
             Unknown = -1
             [New] = 1
             Existing = 2
+            CREATE = [New]
+            OPEN = Existing
         End Enum
 
         Protected language As String

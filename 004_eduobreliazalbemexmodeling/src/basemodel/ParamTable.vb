@@ -39,6 +39,7 @@ Public Class ParamTable
         After
         Last
         [Supplied]
+        AT_END = Last
     End Enum
 
     Public Sub New(ByVal parent As AbstractModel, ByVal name As String)

@@ -66,6 +66,7 @@ Public MustInherit Class AbstractParameter
         Prefix
         Infix
         Suffix
+        LeadOnly = Infix
     End Enum
     'choosing between the default setting and 
     'what the user has specive on input for each

@@ -14,6 +14,7 @@ Imports edu.obrelia.zalbemex.modeling.ui.util
 Imports edu.obrelia.zalbemex.multicorp.core
 Imports edu.obrelia.zalbemex.multicorp.linetopography
 Imports edu.obrelia.zalbemex.multicorp.postprocessing
+Imports edu.obrelia.zalbemex.multicorp.userinterface
 
 #End Region
 
@@ -26,8 +27,38 @@ Namespace basemodel
     ''' Base model of model
     ''' </summary>
     '*********************************************************************
-    <Serializable()> Public MustInherit Class AbstractCase
+    <Serializable()> Partial Public MustInherit Class AbstractCase
         Inherits AggregateModel
+
+        ''' <summary>
+        ''' Position of the corrosion; the values are the CORROSION_TYPE options that callers pass.
+        ''' </summary>
+        Public Enum CorrosionPosition
+            POINT = 1
+            TOP_OF_LINE = 2
+        End Enum
+
+        Public Shared MODEL_ACTION As Integer = -1
+
+        Protected isInstanceDisposed As Boolean = False
+
+        ''' <summary>
+        ''' a dictionary is for keeping and accessing all contained models.
+        ''' </summary>
+        ''' <remarks></remarks>
+        Protected modelMap As Dictionary(Of String, AbstractModel) = New Dictionary(Of String, AbstractModel)
+
+        Protected useDefaultValues As Boolean = True
+
+        Protected mInstanceIndex As Integer = 0
+
+        Protected mCompositionModel, mCondensationModel, mPourbaixModel, mSliceModel As AbstractModel
+        Protected mFlowModel As FlowModel
+        Protected mCorrosionModel, mLocCorrModel As CorrosionModel
+        Protected mPipelineModel As PipeLine
+        Protected mCorrosionResult As CorrosionResult
+        Protected mCurrentSection As PipeSection
+        Protected mCurrentPoint As Integer
 
         ''' <summary>
         ''' Wraps the shared current-instance counter kept on AbstractModel. Every instance of every
@@ -60,22 +91,42 @@ Namespace basemodel
             Return True
         End Function
 
+        Public Function isFlowValid() As Boolean
+            Dim valid As Boolean = True
+            Dim flowType As Integer = getParameter(NameList.FLOW_TYPE).getIntegerValue()
+            valid = flowType > 0
+            valid = flowType = 1
+            Return valid
+        End Function
+
+        ''' <summary>
+        ''' An unselected engine returns False before the simulation type is read. Both must be chosen
+        ''' for the case to be valid.
+        ''' </summary>
+        Public Function isSimulationValid() As Boolean
+            Dim engine As String = getParameter(NameList.SIMULATION_ENGINE).getStringValue()
+            If engine.Equals(NameList.TO_SELECT) Then
+                Return False
+            Else
+                Dim simuType As String = getParameter(NameList.SIMU_TYPE).getStringValue()
+                Dim valid As Boolean = Not simuType.Equals(NameList.TO_SELECT)
+                Return valid
+            End If
+        End Function
+
 #End Region
 
         ''' <summary>
-        ''' The only rule checked is that corrosion type 2 allows flow types 0, 3 or 4. For example,
-        ''' corrosion 2 with flow 1 gives False. Any other corrosion type is always consistent.
+        ''' Only one rule is checked: corrosion type 2 needs flow type 0, 2 or 3. For example, type 2
+        ''' with flow 1 is inconsistent, and every other combination passes.
         ''' </summary>
         Public Overrides Function areOptionsConsistent() As Boolean
-            Dim corr_type As Integer = Me.getParameter(NameList.CORROSION_TYPE).getIntegerValue
-            Dim flow_type As Integer = Me.getParameter(NameList.FLOW_TYPE).getIntegerValue
-            Dim simu_type As Integer = Me.getParameter(NameList.SIMU_TYPE).getIntegerValue
-
-            Dim ret As Boolean = True
-            If corr_type = 2 And flow_type <> 0 And flow_type <> 3 And flow_type <> 4 Then
-                ret = False
-            End If
-            Return ret
+            Dim corrosionType As Integer = getParameter(NameList.CORROSION_TYPE).getIntegerValue()
+            Dim flowType As Integer = getParameter(NameList.FLOW_TYPE).getIntegerValue()
+            Dim simuType As Integer = getParameter(NameList.SIMU_TYPE).getIntegerValue()
+            Dim consistent As Boolean = True
+            If corrosionType = 2 And flowType <> 0 And Not (flowType = 2) And Not (flowType = 3) Then consistent = False
+            Return consistent
         End Function
 
 #Region "Initialization methods"
@@ -226,16 +277,22 @@ Namespace basemodel
         Public Overridable Sub onSimulationTypeChanged()
         End Sub
 
+        Public Overridable Sub onSimulationEngineChanged()
+            'do nothing
+        End Sub
+
+        Public MustOverride Function makeNewPointModel() As PointModel
+
 
 #Region "Key method of model"
 
         ''' <summary>
-        ''' Returns Nothing for any name not listed, including the alias names that setModel
-        ''' accepts.
+        ''' Answers to both the MODEL_NAME_* and the MODEL_TYPE_* keys; other names are looked up in
+        ''' modelMap. Returns Nothing for alias names that setModel accepts and for unknown names.
         ''' </summary>
         Public Overrides Function getModel(ByVal modelName As String) As AbstractModel
             Select Case modelName
-                Case NameList.MODEL_NAME_COMPOSITION
+                Case NameList.MODEL_NAME_COMPOSITION, NameList.MODEL_TYPE_CHEMISTRY_MODEL
                     Return mCompositionModel
                 Case NameList.MODEL_NAME_FLOW_MODEL
                     Return mFlowModel
@@ -245,7 +302,7 @@ Namespace basemodel
                     Return mLocCorrModel
                 Case NameList.MODEL_NAME_CONDENSATION
                     Return mCondensationModel
-                Case NameList.MODEL_NAME_PIPELINE
+                Case NameList.MODEL_NAME_PIPELINE, NameList.MODEL_TYPE_PIPELINE
                     Return mPipelineModel
                 Case NameList.MODEL_NAME_CORROSION_RESULT
                     Return mCorrosionResult
@@ -253,17 +310,29 @@ Namespace basemodel
                     Return mPourbaixModel
                 Case NameList.MODEL_NAME_SLICE_MODEL
                     Return mSliceModel
+                Case Else
+                    If modelMap.ContainsKey(modelName) Then
+                        Return modelMap(modelName)
+                    End If
             End Select
             Return Nothing
         End Function
 
+        Public Function getModels() As AbstractModel()
+            Dim models As List(Of AbstractModel) = New List(Of AbstractModel)
+            For Each model As AbstractModel In modelMap.Values
+                models.Add(model)
+            Next
+            Return models.ToArray
+        End Function
+
         ''' <summary>
-        ''' MODEL_NAME_CORROSION_RESULT has no case here, so that slot keeps its model. Unknown
-        ''' names change nothing.
+        ''' MODEL_NAME_CORROSION_RESULT has no case here, so that slot keeps its model. Other names
+        ''' are removed from modelMap.
         ''' </summary>
         Public Overrides Sub clearModel(ByVal modelName As String)
             Select Case modelName
-                Case NameList.MODEL_NAME_COMPOSITION
+                Case NameList.MODEL_NAME_COMPOSITION, NameList.MODEL_TYPE_CHEMISTRY_MODEL
                     mCompositionModel = Nothing
                 Case NameList.MODEL_NAME_FLOW_MODEL
                     mFlowModel = Nothing
@@ -276,24 +345,28 @@ Namespace basemodel
                     mLocCorrModel = Nothing
                 Case NameList.MODEL_NAME_CONDENSATION
                     mCondensationModel = Nothing
-                Case NameList.MODEL_NAME_PIPELINE
+                Case NameList.MODEL_NAME_PIPELINE, NameList.MODEL_TYPE_PIPELINE
                     mPipelineModel = Nothing
                 Case NameList.MODEL_NAME_POURBAIX_MODEL
                     mPourbaixModel = Nothing
                 Case NameList.MODEL_NAME_SLICE_MODEL
                     mSliceModel = Nothing
+                Case Else
+                    If modelMap.ContainsKey(modelName) Then
+                        modelMap.Remove(modelName)
+                    End If
             End Select
         End Sub
 
         ''' <summary>
         ''' Several names share one slot: both flow names fill mFlowModel, and BATCH_RUN, SINGLE_RUN
         ''' and MODEL_NAME_TOPCORP fill mCorrosionModel. getModel answers only to the MODEL_NAME_*
-        ''' keys. A model of the wrong type throws InvalidCastException, and an unknown name is
-        ''' ignored.
+        ''' keys. A model of the wrong type throws InvalidCastException. Any other name goes into
+        ''' modelMap, where the first model registered under it is kept.
         ''' </summary>
         Public Overrides Sub setModel(ByVal modelName As String, ByVal model As AbstractModel)
             Select Case modelName
-                Case NameList.MODEL_NAME_COMPOSITION
+                Case NameList.MODEL_NAME_COMPOSITION, NameList.MODEL_TYPE_CHEMISTRY_MODEL
                     mCompositionModel = model
                 Case NameList.MODEL_NAME_FLOW_MODEL, NameList.MODEL_NAME_OIL_WATER_WW_FLOW
                     mFlowModel = CType(model, FlowModel)
@@ -306,7 +379,7 @@ Namespace basemodel
                     mLocCorrModel = CType(model, CorrosionModel)
                 Case NameList.MODEL_NAME_CONDENSATION
                     mCondensationModel = model
-                Case NameList.MODEL_NAME_PIPELINE
+                Case NameList.MODEL_NAME_PIPELINE, NameList.MODEL_TYPE_PIPELINE
                     mPipelineModel = CType(model, PipeLine)
                 Case NameList.MODEL_NAME_CORROSION_RESULT
                     mCorrosionResult = CType(model, CorrosionResult)
@@ -314,12 +387,27 @@ Namespace basemodel
                     mPourbaixModel = model
                 Case NameList.MODEL_NAME_SLICE_MODEL
                     mSliceModel = model
+                Case Else
+                    'will add a new key-value pair into dictionary if the key does not exist yet
+                    If Not modelMap.ContainsKey(modelName) Then
+                        modelMap.Add(modelName, model)
+                    Else
+                        'key already exists
+                    End If
             End Select
         End Sub
 
         Public Overrides Function getCorrosionCase() As AggregateModel
             Return Me
         End Function
+
+        Public Overrides Function getCurrentPoint() As Integer
+            Return mCurrentPoint
+        End Function
+
+        Public Overrides Sub setCurrentPoint(ByRef point As Integer)
+            mCurrentPoint = point
+        End Sub
 
 #End Region
 

@@ -27,7 +27,7 @@ Namespace basemodel
     Protected mSimuState As Integer = CorrosionModel.SIMULATION_STATE.Reset
     ''' <summary>
     ''' Kept in the Integer field mSimuState, so comparisons use the underlying values, Reset = 0
-    ''' through Pause = 4.
+    ''' through Pause = 4. Running, Paused, Stopped and Finished name the same values.
     ''' </summary>
     Public Enum SIMULATION_STATE
         Reset
@@ -35,6 +35,17 @@ Namespace basemodel
         Done
         [Resume]
         Pause
+        Running = [Resume]
+        Paused = Pause
+        Stopped = Reset
+        Finished = Done
+    End Enum
+
+    ''' <summary>
+    ''' SIMU_TYPE option index of the run types.
+    ''' </summary>
+    Public Enum SimulationModelType
+        Single_run = 1
     End Enum
 
     ''' <summary>

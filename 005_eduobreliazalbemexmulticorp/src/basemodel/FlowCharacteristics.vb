@@ -198,7 +198,7 @@ Namespace basemodel
 		''' Returns 0, the default value of an unassigned Double. The signature takes a trial x, a
 		''' parameter array and an input name, the same arguments Solver passes to getFunctionValue.
 		''' </summary>
-		Public Overridable Function getFunctionValue(ByVal x As Double, ByVal p() As Double, ByVal inputName As String) As Double
+		Public Overrides Function getFunctionValue(ByVal x As Double, ByVal p() As Double, ByVal inputName As String) As Double
 			'do nothing, to be overrided in solving parameters...
 			Dim a As Double
 			Return a

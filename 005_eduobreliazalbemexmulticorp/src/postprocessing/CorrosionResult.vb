@@ -27,6 +27,8 @@ Namespace postprocessing
         Initial
         Final
         Dynamic
+        History
+        Profile
     End Enum
 
     Private currAnalysisType As ANALYSIS_TYPE
