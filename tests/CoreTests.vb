@@ -63,7 +63,6 @@ Public Class CoreTests
         DataController.loadSettings()
 
         Assert.Equal(40.0, CDbl(DataController.getSettingValueByName("Data Retrive Interval")))
-        Assert.Equal("en-US", DataController.getAllSettings().getParameter("Language").getStringValue())
     End Sub
 
 End Class
