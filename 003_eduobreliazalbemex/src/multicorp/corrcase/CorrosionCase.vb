@@ -90,6 +90,9 @@ Public Class CorrosionCase
             'Create dir for the new a new CorrosionCase instance
             fileManager.createDirectory()
 
+            '-- A new case starts from the default document
+            readDefaultValue()
+
             'Use initialize method to load the cases
             initialize(fileManager.InputFilePath, action)
             listenToOptionParamters()
@@ -981,9 +984,9 @@ Public Class CorrosionCase
     End Function
 
     ''' <summary>
-    ''' Maps the simulation engine and simulation type to a result class. Engine 2 gives
-    ''' FreePostProcessingResult for simulation options 0 and 1. Unknown engines or options give
-    ''' Nothing, and readSubModels then skips the result.
+    ''' Maps the simulation engine and simulation type to a result class. Engine 2 (FREECORP, another
+    ''' version whose FreePostProcessingResult is not here) gives no result. Unknown engines or options
+    ''' give Nothing, and readSubModels then skips the result.
     ''' </summary>
     Private Function genCorrosionResultByType() As CorrosionResult
         '-- Create result according to case type and simulation engine type
@@ -1010,9 +1013,9 @@ Public Class CorrosionCase
                     Case 2
                         Return Nothing
                     Case 1
-                        Return New FreePostProcessingResult(Me)
+                        Return Nothing
                     Case 0
-                        Return New FreePostProcessingResult(Me)
+                        Return Nothing
                     Case Else
                         Return Nothing
                 End Select
