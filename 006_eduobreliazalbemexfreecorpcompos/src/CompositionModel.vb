@@ -98,7 +98,6 @@ Public Class CompositionModel
     End Sub
 
 #Region "Aqueous Chemistry Calculation"
-    Private mTempSpeciesConcentration() As Double
     'Sets current concentration
     Private Sub initCal()
         ' ReDim takes an upper bound, so the array has one more slot than the list. Slots are in

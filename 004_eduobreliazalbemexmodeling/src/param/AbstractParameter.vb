@@ -669,6 +669,12 @@ Public MustInherit Class AbstractParameter
     End Sub
 
     ''' <summary>
+    ''' Only a numeric Parameter follows another parameter; the base class keeps no link.
+    ''' </summary>
+    Public Overridable Sub setDependingParam(ByVal name As String)
+    End Sub
+
+    ''' <summary>
     ''' The base class keeps no value, so this does nothing.
     ''' </summary>
     Public Overridable Sub setValue(ByVal v As Object, Optional ByVal calculate As Boolean = True, Optional ByVal checkLimit As Boolean = True)

@@ -903,7 +903,7 @@ Public Class Parameter
         End If
     End Function
 
-    Public Sub setDependingParam(ByVal name As String)
+    Public Overrides Sub setDependingParam(ByVal name As String)
         Me.setDependingParamName(name)
         ' The name must resolve to a parameter, or registering the listener fails.
         Me.getDependingParam.registerListener(Me)

@@ -50,8 +50,6 @@ Namespace basemodel
 
         Protected useDefaultValues As Boolean = True
 
-        Protected mInstanceIndex As Integer = 0
-
         Protected mCompositionModel, mCondensationModel, mPourbaixModel, mSliceModel As AbstractModel
         Protected mFlowModel As FlowModel
         Protected mCorrosionModel, mLocCorrModel As CorrosionModel

@@ -11,11 +11,12 @@ Public MustInherit Class ChemistryModel
 
     Inherits AbstractModel
 
-    Private mNameIndex() As Integer = New Integer(19) {}
-    Private mSpecSize As Integer = 0
+    Protected mNameIndex() As Integer = New Integer(19) {}
+    Protected mSpecSize As Integer = 0
     Protected mIonicStrength As Double
 
-    Private mReactions As List(Of Reaction)
+    Protected mReactions As List(Of Reaction)
+    Protected mTempSpeciesConcentration() As Double
 
     Protected mMFDensity As Double
     Protected mMFViscosity As Double

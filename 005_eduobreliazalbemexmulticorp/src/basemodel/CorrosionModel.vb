@@ -100,6 +100,29 @@ Namespace basemodel
     End Function
 
     ''' <summary>
+    ''' Nothing to prepare in the base; the point model hands its data to the engine here.
+    ''' </summary>
+    Public Overridable Function prepareSimulation() As Boolean Implements simulateBehavior.prepareSimulation
+        Return True
+    End Function
+
+    Public MustOverride Function wasSimulationSuccess() As Boolean
+    Public MustOverride Function makeParameterState() As AbstractModel.ModelState
+    Public MustOverride Function makeOptionState() As AbstractModel.ModelState
+    Public MustOverride Function useCreateCaseButton() As Boolean
+
+    Public Overridable Sub makeOutputOptionList()
+    End Sub
+
+    Public Overridable Function useOutputButton() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function useSelectParamButton() As Boolean
+        Return False
+    End Function
+
+    ''' <summary>
     ''' Localized corrosion applies only to a PointModel whose case is not TLC corrosion.
     ''' </summary>
     Public Function isLocalizedCorrosionPossible() As Boolean

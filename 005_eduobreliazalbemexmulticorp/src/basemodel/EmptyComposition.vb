@@ -6,5 +6,9 @@ Namespace basemodel
 Partial Public Class EmptyComposition
     Inherits ChemistryModel
 
+    Public Sub New(ByRef cc As AggregateModel)
+        MyBase.New(cc)
+    End Sub
+
 End Class
 End Namespace

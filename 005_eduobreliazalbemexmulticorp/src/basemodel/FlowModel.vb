@@ -888,6 +888,25 @@ Namespace basemodel
         End Function
 
         ''' <summary>
+        ''' The FLOW_TYPE option of the case.
+        ''' </summary>
+        Public Overridable Function getFlowType() As Integer
+            Return mCorrosionCase.getParameter(NameList.FLOW_TYPE).getIntegerValue
+        End Function
+
+        Public Overridable Function IsLogScale() As Boolean
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' The total pressure drop of the flow characteristics; NaN when there are none.
+        ''' </summary>
+        Public Overridable Function calcPressureDrop() As Double
+            If mFlowCharacteristics Is Nothing Then Return Double.NaN
+            Return mFlowCharacteristics.getTotalPressureDrop()
+        End Function
+
+        ''' <summary>
         ''' The base model has no plot, so callers get Nothing unless a subclass overrides these
         ''' methods.
         ''' </summary>

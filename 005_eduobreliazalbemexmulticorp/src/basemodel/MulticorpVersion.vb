@@ -50,7 +50,7 @@ Public Class MulticorpVersion
     ''' Identify the type of product and mode in use.
     ''' </summary>
     Public Overloads Shared Sub configureModes()
-        mTitleName = NameList.Application.Name() & "/" & tlcjip
+        mTitleName = NameList.Application.Name & "/" & tlcjip
         ' Version control
         If AbstractModel.isOUVersion = True Then
             ' OU builds get "-OU" placed ahead of the debug marker appended below.

@@ -9,6 +9,10 @@ Namespace chemistry
     Partial Public Class TLCChemistry
         Inherits ChemistryModel
 
+        Public Sub New(ByRef cc As AggregateModel)
+            MyBase.New(cc)
+        End Sub
+
         ''' <summary>
         ''' NaN spreads through any arithmetic, so callers must test Double.IsNaN before using this
         ''' constant.

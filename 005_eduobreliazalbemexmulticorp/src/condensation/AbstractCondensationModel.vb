@@ -18,6 +18,11 @@ Namespace condensation
         Implements FlowTypeChangeListener, OptionChangeListener
 
         ''' <summary>
+        ''' The TLC water chemistry that this model owns.
+        ''' </summary>
+        Protected mTLCCompositionModel As ChemistryModel
+
+        ''' <summary>
         ''' This constructor to be used to construct the mosule for manual input cases
         ''' </summary>
         ''' <param name="cc">An instant of CorrosionCase</param>

@@ -264,7 +264,7 @@ Namespace linetopography
         ''' <param name="name">old name of the section</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function getSection(name As String) As PipeSection
+        Public Overloads Function getSection(name As String) As PipeSection
             ' This is a linear search by model name over all sections; Nothing means no section
             ' has that key.
             Dim sections() As ParamGroup = getAllSections()
@@ -508,7 +508,7 @@ Namespace linetopography
         ''' <param name="pos">position where the section should be added.</param>
         ''' <remarks>
         ''' </remarks>
-        Public Sub addSection(modelName As String, selectedSec As PipeSection,
+        Public Overloads Sub addSection(modelName As String, selectedSec As PipeSection,
                               pos As ParamTable.Placement,
                               Optional displayName As String = Nothing)
             Dim p As PipeSection = selectedSec

@@ -19,9 +19,11 @@ Namespace postprocessing
     ''' <summary>
     ''' These flags are Shared, so every CorrosionResult instance reads and writes the same values.
     ''' </summary>
-    Private Shared mHasData As Boolean = False
-    Private Shared mIsDisplayed As Boolean = False
-    Private Shared mIsDataSet As Boolean = False
+    Protected Shared mHasData As Boolean = False
+    Protected Shared mIsDisplayed As Boolean = False
+    Protected Shared mIsDataSet As Boolean = False
+    Protected mCorrosionResultName As String
+    <NonSerialized()> Protected outputFileReader As System.IO.StreamReader
 
     Public Enum ANALYSIS_TYPE
         Initial
@@ -65,6 +67,18 @@ Namespace postprocessing
     Public Overridable Function hasData() As Boolean
 
     End Function
+
+    Public MustOverride Sub doLoadData(ByVal newPath As String)
+    Public MustOverride Function getLoadState() As ModelState
+    Public MustOverride Function getParameterSelectionState() As ModelState
+    Public MustOverride Function getDisplayState() As ModelState
+
+    ''' <summary>
+    ''' Only the line run writes a flow-viewer report.
+    ''' </summary>
+    Public Overridable Sub generateFlotoolsReport(ByVal path As String)
+        Trace.WriteLine("No flow-viewer report for " & ModelName, TraceEventType.Error.ToString)
+    End Sub
 
     Public Overrides Function arePreprocsDone() As Boolean
         Dim corrMod As CorrosionModel = mCorrosionCase.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)

@@ -15,6 +15,9 @@ Namespace postprocessing
 <Serializable()> Public Class LineModelResult
     Inherits MultiplexModelResult
 
+    Private pointResults As List(Of SinglePointModelResult)
+    Private allLineRunData As ArrayList
+
     Public Sub New(ByVal cc As AggregateModel)
         MyBase.New(cc)
         pointResults = New List(Of SinglePointModelResult)
@@ -422,7 +425,7 @@ Namespace postprocessing
         fptools.Close()
         flotools.Close()
 
-        Process.Start(edu.obrelia.zalbemex.modeling.globalresources.NameList.FLOTOOLS_EXECUTABLE, path)
+        System.Diagnostics.Process.Start(edu.obrelia.zalbemex.modeling.globalresources.NameList.FLOTOOLS_EXECUTABLE, path)
 
 
     End Sub

@@ -17,7 +17,6 @@ Namespace postprocessing
     <Serializable()> Public Class MultiplexModelResult
         Inherits CorrosionResult
         Private _outputData As CultureInfo
-        Private outputFileReader As StreamReader
         Private valsTable As Hashtable 'hash table, key=Parameter name, value=value array
         Private varyParamNames() As String 'it is a set of parameter names, which represent the keys of valsHash
         Private varyValsSelections() As Integer 'set of selection in GUI.

@@ -4,9 +4,9 @@ Namespace Global.edu.obrelia.zalbemex.modeling.Results
     ''' </summary>
     <Serializable()> Public Class PointResult
         Private mValues As New Dictionary(Of String, String)
-        Private mCulture As Globalization.CultureInfo
+        Private mCulture As System.Globalization.CultureInfo
 
-        Public Sub New(ByVal names() As String, ByVal values() As String, ByVal culture As Globalization.CultureInfo)
+        Public Sub New(ByVal names() As String, ByVal values() As String, ByVal culture As System.Globalization.CultureInfo)
             mCulture = culture
             For i As Integer = 0 To Math.Min(names.Length, values.Length) - 1
                 mValues(names(i).Trim()) = values(i).Trim()

@@ -57,6 +57,12 @@ Namespace postprocessing
         dataOfLoops = New ArrayList
     End Sub
 
+    Public Sub New(ByVal cc As AggregateModel)
+        MyBase.New(cc)
+        mCorrosionResultName = NameList.MODEL_NAME_SINGLE_POINT_MODEL_RESULT
+        dataOfLoops = New ArrayList
+    End Sub
+
     ''' <summary>
     ''' This counts parsed loops. The load state instead follows mHasData, which is set only after a
     ''' load runs to the end.

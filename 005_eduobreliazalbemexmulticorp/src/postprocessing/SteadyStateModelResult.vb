@@ -13,6 +13,7 @@ Namespace postprocessing
 
         Inherits CorrosionResult
 
+        Private data As ArrayList
 
         ''' <summary>
         ''' Starts with an empty list, so hasData is False and getDataset returns Nothing until
