@@ -1,6 +1,5 @@
 Imports edu.obrelia.zalbemex.modeling.observer
 Imports edu.obrelia.zalbemex.modeling.globalresources
-Imports edu.obrelia.zalbemex.modeling.globalresources.NameList
 Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.reac
 Imports edu.obrelia.zalbemex.modeling.param
@@ -42,7 +41,7 @@ Public Class CompositionModel
     Public Overrides Function isModelValid() As Boolean
         ' N2 is zeroed before the sum so that, if it is in this group, a value left from an
         ' earlier run is not counted.
-        getParameter(NameList.N2_GAS_CONTENT).setValue(0, True, True, False)
+        getParameter(NameList.N2_GAS_CONTENT).setValue(0, True, True)
         Dim sumOfPP As Double = 0.0
         For Each param As AbstractParameter In _
             DirectCast(getParamGroup("CompoCol1"), AbstractModel).getAllParameters
@@ -54,7 +53,7 @@ Public Class CompositionModel
         ' takes the remainder, e.g. total 10 with partial pressures summing to 7.5 gives N2 = 2.5.
         ' On failure N2 stays at 0.
         If sumOfPP < totalP Then
-            getParameter(NameList.N2_GAS_CONTENT).setValue((totalP - sumOfPP), True, True, False)
+            getParameter(NameList.N2_GAS_CONTENT).setValue((totalP - sumOfPP), True, True)
             Return True
         Else
             Trace.WriteLine(String.Format("ERROR:Sum of Partial Pressures ({0}) exceeds total pressure ({1})", sumOfPP, totalP))
@@ -85,7 +84,7 @@ Public Class CompositionModel
         If isModelValid() Then
             afterCalculation()
             mIsCalculationDone = True
-            mState = StateEnum.FINISHED
+            mState = ModelState.FINISHED
             notifyStateListeners()
             Dim msg As String = _
             String.Format(Messages.getTranslatedMsgDesc(Messages.TRACE_MODEL_CALCULATION_DONE), NameList.MODEL_NAME_COMPOSITION)
@@ -194,14 +193,14 @@ Public Class CompositionModel
         Try
             ' These parameters are set before initCal, which reads the HAc total. Alkalinity is
             ' zeroed because the bisection adds it as a charge term.
-            getParameter(WATER_SPEC_HAC_AC).setValue(Top_HAcAc_Concentration, True, True, False)
-            getParameter(NameList.PH_TYPE).setValue(pHType.HYDROCARBON, True, True, False)
-            getParameter(ALKALINITY).setValue(0.0, True, False, False)
+            getParameter(WATER_SPEC_HAC_AC).setValue(get_Top_HAcAc_Concentration(), True, True)
+            getParameter(NameList.PH_TYPE).setValue(Array.IndexOf(PH_TYPE_OPTIONS, OPT_CONDENSED_WATER), True, True)
+            getParameter(ALKALINITY).setValue(0.0, True, False)
             initCal()
             mPH = get_pure_pH()
             updateModelValue()
             mIsCalculationDone = True
-            mState = StateEnum.FINISHED
+            mState = ModelState.FINISHED
             If DirectCast(mCorrosionCase, AbstractModel).getParameter(NameList.CORROSION_TYPE).getIntegerValue <> 1 Then
                 Trace.Write("TLC Chemistry pH is calculated at " & Round(mPH, 2).ToString, TraceEventType.Information.ToString)
             End If
@@ -216,7 +215,7 @@ Public Class CompositionModel
         ' values.
         For i As Integer = 0 To WATER_SPECS_LIST.Length - 1
             If getParameter(WATER_SPECS_LIST(i)).IsOutput Then
-                getParameter(WATER_SPECS_LIST(i)).setValue(getSpeciesConcentrationinPPM(WATER_SPECS_LIST(i), mTempSpeciesConcentration(i)), True, True, False)
+                getParameter(WATER_SPECS_LIST(i)).setValue(getSpeciesConcentrationinPPM(WATER_SPECS_LIST(i), mTempSpeciesConcentration(i)), True, True)
                 getParameter(WATER_SPECS_LIST(i)).HasResult = True
             End If
         Next
@@ -227,18 +226,18 @@ Public Class CompositionModel
             getParameter(WATER_SPEC_H2S).getDoubleValue + _
             getParameter(WATER_SPEC_HS).getDoubleValue + _
             getParameter(WATER_SPEC_S2).getDoubleValue
-        getParameter(WATER_SPEC_H2S_HS_S).setValue(parH2S_HS_S, True, True, False)
+        getParameter(WATER_SPEC_H2S_HS_S).setValue(parH2S_HS_S, True, True)
         '-----------
         Dim parHAc As Double = getHAcPartialPressure(getTempConc(WATER_SPEC_HAC))
-        getParameter(HAC_GAS_CONTENT).setValue(parHAc, True, True, False)
-        getParameter(PH).setValue(mPH, True, True, True)
-        getParameter(IONIC_STRENGTH).setValue(mIonicStrength, True, False, False)
+        getParameter(HAC_GAS_CONTENT).setValue(parHAc, True, True)
+        getParameter(PH).setValue(mPH, True, True)
+        getParameter(IONIC_STRENGTH).setValue(mIonicStrength, True, False)
 
         'Calculate corresponding saturation levels
-        getParameter(FECO3_SATURATION_LEVEL).setValue(getFeCO3SaturationLevel(), True, True, False)
-        getParameter(CACO3_SATURATION_LEVEL).setValue(getCaCO3SaturationLevel(), True, True, False)
-        getParameter(CASO4_SATURATION_LEVEL).setValue(geCaSO4SaturationLevel(), True, True, False)
-        getParameter(FES_SATURATION_LEVEL).setValue(getFeSSaturationLevel(), True, True, False)
+        getParameter(FECO3_SATURATION_LEVEL).setValue(getFeCO3SaturationLevel(), True, True)
+        getParameter(CACO3_SATURATION_LEVEL).setValue(getCaCO3SaturationLevel(), True, True)
+        getParameter(CASO4_SATURATION_LEVEL).setValue(geCaSO4SaturationLevel(), True, True)
+        getParameter(FES_SATURATION_LEVEL).setValue(getFeSSaturationLevel(), True, True)
 
 
         'identify the reactions and species
@@ -255,14 +254,14 @@ Public Class CompositionModel
             If cbParam.getValue = 1 Then
                 For Each abstPar As AbstractParameter In getAllParameters()
                     If Not abstPar.IsEnabled Then
-                        abstPar.setVisibility(False)
+                        abstPar.IsVisible = False
                     End If
                 Next
                 getParamGroup("Hydrocarbon content").setVisibility(False)
             Else
                 For Each abstPar As AbstractParameter In getAllParameters()
                     If Not abstPar.IsEnabled Then
-                        abstPar.setVisibility(True)
+                        abstPar.IsVisible = True
                     End If
                 Next
                 getParamGroup("Hydrocarbon content").setVisibility(True)
@@ -398,7 +397,7 @@ Public Class CompositionModel
     Private Sub calculate_species_concentration_unknown_pH()
         ' When CO2 gas content is zero, CO2 keeps the value loaded by initCal.
         If Not getParameter(CO2_GAS_CONTENT).getDoubleValue = 0 Then
-            setTempConc(WATER_SPEC_CO2, specs_CO2l)
+            setTempConc(WATER_SPEC_CO2, get_specs_CO2l())
         End If
         setTempConc(WATER_SPEC_H2CO3, get_specs_H2CO3(getTempConc(WATER_SPEC_CO2)))
         ' Order matters: H needs H2CO3 and the given HCO3, then pH, OH and CO3 are built from H,
@@ -417,7 +416,7 @@ Public Class CompositionModel
         mPH = getParameter(PH).getDoubleValue
         ' For example, pH 5 gives H = 1e-5 mol/L.
         setTempConc(WATER_SPEC_H, 10 ^ (-mPH))
-        setTempConc(WATER_SPEC_CO2, specs_CO2l)
+        setTempConc(WATER_SPEC_CO2, get_specs_CO2l())
         setTempConc(WATER_SPEC_OH, get_specs_OH(getTempConc(WATER_SPEC_H)))
         setTempConc(WATER_SPEC_H2CO3, get_specs_H2CO3(getTempConc(WATER_SPEC_CO2)))
         setTempConc(WATER_SPEC_HCO3, get_specs_HCO3(getTempConc(WATER_SPEC_H2CO3), getTempConc(WATER_SPEC_H)))
@@ -427,7 +426,7 @@ Public Class CompositionModel
     End Sub
 
     Private Sub calculate_species_concentration_H2S_HAc()
-        setTempConc(WATER_SPEC_H2S, specs_H2Sl())
+        setTempConc(WATER_SPEC_H2S, get_specs_H2Sl())
         setTempConc(WATER_SPEC_HS, get_specs_HS(getTempConc(WATER_SPEC_H2S), getTempConc(WATER_SPEC_H)))
         setTempConc(WATER_SPEC_S2, get_specs_S(getTempConc(WATER_SPEC_HS), getTempConc(WATER_SPEC_H)))
         ' Ac must be computed before HAc, which is derived from it.
@@ -456,7 +455,7 @@ Public Class CompositionModel
                   getSumOfChargeConc(New String() {WATER_SPEC_Cl, WATER_SPEC_SO4})
         alk = alkPre
 
-        getParameter(ALKALINITY).setValue(alk, True, False, False)
+        getParameter(ALKALINITY).setValue(alk, True, False)
         If sumOfChargeConc > 0 Then
             setTempConc(WATER_SPEC_Cl, getTempConc(WATER_SPEC_Cl) + sumOfChargeConc)
         Else
@@ -476,7 +475,7 @@ Public Class CompositionModel
             cleanWaterSpecsConcentration(New String() {WATER_SPEC_FE2, WATER_SPEC_NA, _
                                                       WATER_SPEC_CA2, WATER_SPEC_BA, WATER_SPEC_K, WATER_SPEC_Mg, _
                                                       WATER_SPEC_SR, WATER_SPEC_Cl, WATER_SPEC_SO4})
-            getParameter(ALKALINITY).setValue(0.0, True, False, False)
+            getParameter(ALKALINITY).setValue(0.0, True, False)
         End If
         mIonicStrength = 0.1
         tempIonicStrength = 1
@@ -485,7 +484,7 @@ Public Class CompositionModel
         While Not ((Abs(mIonicStrength - tempIonicStrength)) / tempIonicStrength < 0.01)
             Trace.WriteLine("strength: " + mIonicStrength.ToString + ", temp: " + tempIonicStrength.ToString)
             ' CO2 and H2CO3 are set again on every pass before the bisection uses H2CO3.
-            setTempConc(WATER_SPEC_CO2, specs_CO2l)
+            setTempConc(WATER_SPEC_CO2, get_specs_CO2l())
             setTempConc(WATER_SPEC_H2CO3, get_specs_H2CO3(getTempConc(WATER_SPEC_CO2)))
 
             solve_charge_balance_equation()
