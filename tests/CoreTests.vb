@@ -50,6 +50,7 @@ Public Class CoreTests
     <Fact>
     Public Sub ASavedSettingLoadsAgain()
         AbstractModel.isLicenseValid = True
+        DataController.setupUnitSystem()
         DataController.USER_SETTINGS_PATH = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
         File.WriteAllText(DataController.USER_SETTINGS_PATH, "<MulticorpProperties><ParamGroup name='Settings'>" &
             "<Parameter className='edu.obrelia.zalbemex.modeling.param.OptionParameter' name='Language' options='LANGUAGE_OPTIONS' currentSelection='0'/>" &
