@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8765")>  _
+        Public ReadOnly Property LicenseServerUrl() As String
+            Get
+                Return CType(Me("LicenseServerUrl"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -12,7 +12,7 @@ Namespace licensing
     Public Class HomeGrownLicenseManager : Implements ILicenseManager
 
 
-        Private Const LICENSE_SERVER_URL As String = "http://203.0.113.10:8000"
+        Private ReadOnly LICENSE_SERVER_URL As String = My.Settings.LicenseServerUrl
         Private Const DEFAULT_GRACE_PERIOD_DAYS As Integer = 14
         Private Const HTTP_TIMEOUT_MS As Integer = 15000
         Private Const REVALIDATION_INTERVAL_MINUTES As Integer = 4
@@ -404,7 +404,7 @@ Namespace licensing
             Dim postTask = httpClient.PostAsync(endpoint, content)
             postTask.Wait()
 
-            If Not postTask.IsCompletedSuccessfully Then Return Nothing
+            If Not postTask.Status = TaskStatus.RanToCompletion Then Return Nothing
 
             Dim httpResponse = postTask.Result
             Dim readTask = httpResponse.Content.ReadAsStringAsync()
@@ -471,7 +471,7 @@ Namespace licensing
 
             Dim combined = $"{machineName}|{userName}|{processorId}|{motherboardSerial}|{biosSerial}|{diskSerial}"
 
-            Using sha256 = SHA256.Create()
+            Using sha256 = Security.Cryptography.SHA256.Create()
                 Dim hashBytes = sha256.ComputeHash(Encoding.UTF8.GetBytes(combined))
                 Return BitConverter.ToString(hashBytes).Replace("-", "").ToLowerInvariant()
             End Using

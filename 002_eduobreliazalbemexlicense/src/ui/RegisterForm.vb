@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 Namespace ui
 Public Class RegisterForm
 
-    Dim license As licensing.LicenseManager
+    Dim license As Func(Of licensing.User, Boolean)
 
     Private _bw As System.ComponentModel.BackgroundWorker
     Dim registerTimer As System.Windows.Forms.Timer
@@ -13,7 +13,7 @@ Public Class RegisterForm
         InitializeComponent()
     End Sub
 
-    Public Sub New(license As licensing.LicenseManager)
+    Public Sub New(license As Func(Of licensing.User, Boolean))
 
         InitializeComponent()
         Me.license = license
@@ -75,12 +75,14 @@ Public Class RegisterForm
     Private Function CheckForInternetConnection() As Boolean
         Try
             Using client = New Net.WebClient()
-                ' The stream is opened only to prove the server answers; any exception, whatever
-                ' its cause, counts as no connection.
-                Using stream As IO.Stream = client.OpenRead(My.Resources.REGISTRATION_SERVER)
+                ' The stream is opened only to prove the server answers; an HTTP error answer counts
+                ' as an answer, any other exception as no connection.
+                Using stream As IO.Stream = client.OpenRead(My.Settings.LicenseServerUrl)
                     Return True
                 End Using
             End Using
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            Return True
         Catch
             Return False
         End Try
@@ -191,18 +193,17 @@ Public Class RegisterForm
 
     Private Function validateForm() As Boolean
 
-        Dim userInfoInput As New brilevio.Licensing.UserInfo(nameTextBox.Text.Trim(), emailTextBox.Text.Trim())
-        Dim userIdentityInput As New brilevio.Licensing.UserIdentity()
+        Dim userInput As New licensing.User With {.Name = nameTextBox.Text.Trim(), .Email = emailTextBox.Text.Trim()}
 
         If Not textBoxIsEmpty(orgnizationTextBox) Then
-            userIdentityInput.Data.Add("Organization", orgnizationTextBox.Text.Trim())
+            userInput.Organization = orgnizationTextBox.Text.Trim()
         End If
 
         If Not textBoxIsEmpty(phoneTextBox) Then
-            userIdentityInput.Data.Add("Phone", phoneTextBox.Text.Trim())
+            userInput.Phone = phoneTextBox.Text.Trim()
         End If
 
-        Return license.activate(userInfoInput, userIdentityInput)
+        Return license(userInput)
 
     End Function
 
