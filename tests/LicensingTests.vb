@@ -1,3 +1,9 @@
+Imports System.Configuration
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Security.Cryptography
+Imports System.Text
 Imports System.Text.Json
 Imports edu.obrelia.zalbemex.license.licensing
 Imports Xunit
@@ -14,5 +20,106 @@ Public Class LicensingTests
         Assert.Equal("t", response.Token)
         Assert.Null(response.GracePeriodDays)
     End Sub
+
+End Class
+
+' Runs the licence manager against the licence-server stand-in (stubs/LicenseServer), which refuses everything.
+Public Class LicenseManagerTests
+    Implements IDisposable
+
+    Private ReadOnly server As Process
+    Private ReadOnly requests As New Concurrent.ConcurrentQueue(Of String)
+    Private ReadOnly statePath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+    Private ReadOnly ui As New FixedUI()
+
+    Public Sub New()
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        server = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LicenseServer.exe")}"" {port}") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        AddHandler server.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then requests.Enqueue(e.Data)
+        server.BeginOutputReadLine()
+        Assert.True(Saw("listening"))
+        Dim settings = Type.GetType("edu.obrelia.zalbemex.license.My.MySettings, eduobreliazalbemexlicense").GetProperty("Default").GetValue(Nothing)
+        CType(settings, SettingsBase)("LicenseServerUrl") = $"http://127.0.0.1:{port}"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        server.Kill()
+        File.Delete(statePath)
+    End Sub
+
+    Private Function Saw(line As String, Optional milliseconds As Integer = 10000) As Boolean
+        Return Threading.SpinWait.SpinUntil(Function() requests.Contains(line), milliseconds)
+    End Function
+
+    Private Function SavedRegistration() As HomeGrownLicenseManager
+        Dim json = JsonSerializer.Serialize(New HomeGrownValidationState With {.Registered = True, .LicenseKey = "K", .ServerToken = "T"})
+        File.WriteAllText(statePath, Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(json), Nothing, DataProtectionScope.CurrentUser)))
+        Return New HomeGrownLicenseManager("", statePath, ui, "Multicorp")
+    End Function
+
+    <Fact>
+    Public Sub RegistrationIsRefusedAndNoStateIsWritten()
+        ui.User = New User With {.Name = "Ann", .Email = "ann@example.org", .Organization = "Lab", .Phone = "1"}
+        Assert.False(New HomeGrownLicenseManager("", statePath, ui, "Multicorp").checkAuthorization())
+        Assert.True(Saw("POST /api/v1/mc5/activate"))
+        Assert.StartsWith("License not valid.", Assert.Single(ui.Messages))
+        Assert.False(File.Exists(statePath))
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationWithoutNameOrEmailSendsNothing()
+        For Each user In {New User With {.Email = "ann@example.org", .Organization = "Lab"}, New User With {.Name = "Ann", .Organization = "Lab"}}
+            ui.User = user
+            Assert.False(New HomeGrownLicenseManager("", statePath, ui, "Multicorp").checkAuthorization())
+        Next
+        Assert.False(Saw("POST /api/v1/mc5/activate", 1000))
+        Assert.Empty(ui.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub ValidatingASavedRegistrationIsRefused()
+        Dim manager = SavedRegistration()
+        Assert.False(manager.checkAuthorization())
+        Assert.False(manager.IsSessionValid)
+        Assert.True(Saw("POST /api/v1/mc5/validate"))
+        Assert.StartsWith("License not valid.", Assert.Single(ui.Messages))
+    End Sub
+
+    <Fact>
+    Public Sub ListActivationsGivesNothingAndDeactivationFails()
+        Dim manager = SavedRegistration()
+        Assert.Null(manager.listActivations())
+        Dim result = manager.deactivateSelf()
+        Assert.False(result.Success OrElse result.DeactivatedSelf)
+        Assert.True(Saw("POST /api/v1/mc5/activations") AndAlso Saw("POST /api/v1/mc5/deactivate-by-token"))
+    End Sub
+
+    ' Returns fixed user data, answers "No" to every question and records what it is told.
+    Private Class FixedUI
+        Implements ILicensingUI
+        Public User As User
+        Public ReadOnly Messages As New List(Of String)
+        Public Function getRegistrationInfo(validationCallback As Func(Of User, Boolean)) As Boolean Implements ILicensingUI.getRegistrationInfo
+            Return validationCallback(User)
+        End Function
+        Public Function showMessageForInvalidSession(validityMsg As String, options As MessageOptions) As String Implements ILicensingUI.showMessageForInvalidSession
+            Messages.Add(validityMsg)
+            Return "No"
+        End Function
+        Public Sub notifyNoInternetConnection() Implements ILicensingUI.notifyNoInternetConnection
+            Messages.Add("no internet")
+        End Sub
+        Public Sub showActivations(machines As List(Of MachineInfo), seatLimit As Integer?) Implements ILicensingUI.showActivations
+            Messages.Add("activations")
+        End Sub
+        Public Sub notifyOfflineGracePeriod(reason As String, daysUsed As Integer, graceDays As Integer) Implements ILicensingUI.notifyOfflineGracePeriod
+            Messages.Add("offline grace")
+        End Sub
+        Public Sub clearOfflineGracePeriod() Implements ILicensingUI.clearOfflineGracePeriod
+        End Sub
+    End Class
 
 End Class
