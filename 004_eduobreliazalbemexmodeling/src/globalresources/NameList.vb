@@ -1080,6 +1080,8 @@ Public Class NameList
     Public Shared APP_DIR_DEFAULT_SETTINGS_FILE As String = System.IO.Path.GetDirectoryName(GetType(NameList).Assembly.Location) & "\MulticorpProperties.xml"
     Public Shared SHOW_LESS As String = "Show Less"
     Public Shared SIMULATION_ENGINE As String = "Simulation Engine"
+    ' Engine 1 runs the point, parametric and line models; engine 2 is the free post-processing (CorrosionCase.genCorrosionResultByType).
+    Public Shared SIMULATION_ENGINE_OPTIONS As String() = {TO_SELECT, "Multicorp", "Freecorp"}
     Public Shared OPT_CONDENSED_WATER As String = OPT_PH_PURE_WATER
     Public Shared MODEL_NAME_FREECORP As String = "FreecorpModel"
     Public Shared MODEL_NAME_FREECORP_STEADY_STATE As String = "FreecorpSteadyStateModel"
