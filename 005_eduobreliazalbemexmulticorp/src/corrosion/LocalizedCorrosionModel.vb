@@ -17,5 +17,30 @@ Namespace corrosion
             mModelName = NameList.MODEL_NAME_LOCALIZED_CORROSION
         End Sub
 
+        ''' <summary>
+        ''' It follows the point run it listens to: done when that run is done.
+        ''' </summary>
+        Public Overrides Function wasSimulationSuccess() As Boolean
+            Return mSimuState = SIMULATION_STATE.Done
+        End Function
+
+        ''' <summary>
+        ''' It has no parameters or output options of its own to choose.
+        ''' </summary>
+        Public Overrides Function makeParameterState() As ModelState
+            Return ModelState.IntermediateOK
+        End Function
+
+        Public Overrides Function makeOptionState() As ModelState
+            Return ModelState.Success
+        End Function
+
+        ''' <summary>
+        ''' The point run it belongs to offers the button.
+        ''' </summary>
+        Public Overrides Function useCreateCaseButton() As Boolean
+            Return False
+        End Function
+
     End Class
 End Namespace
