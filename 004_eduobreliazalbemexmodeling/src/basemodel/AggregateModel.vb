@@ -50,6 +50,15 @@ Namespace basemodel
             ' throws.
             language = Me.mInputXmlNode.Attribute("language").Value
         End Sub
+
+        ''' <summary>
+        ''' The counterpart of readLanguage: the language field and the attribute of the case element
+        ''' read follow CASE_LANGUAGE.
+        ''' </summary>
+        Protected Sub makeLanguageXMLAttribute()
+            language = getParameter(globalresources.NameList.CASE_LANGUAGE).getStringValue
+            If mInputXmlNode IsNot Nothing Then mInputXmlNode.SetAttributeValue("language", language)
+        End Sub
         Public Overrides Function getModelType() As String
         End Function
 

@@ -1063,7 +1063,7 @@ Public Class CorrosionCase
     ''' composition, flow, condensation and corrosion sections. Each section is written only when
     ''' its option is selected.
     ''' </summary>
-    Public Overrides Sub writeCaseFile(ByRef fStream As IO.StreamWriter)
+    Public Overrides Sub writeCaseFile(ByRef fStream As System.IO.StreamWriter)
 
         MyBase.writeCaseFile(fStream)
 
