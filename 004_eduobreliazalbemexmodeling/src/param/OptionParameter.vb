@@ -18,6 +18,7 @@ Namespace param
     <Serializable>
     Public Class OptionParameter
         Inherits AbstractParameter
+        Implements OptionChangeListener
 #Region "Members"
         ''' <summary>
         ''' These are the allowed choices. mCurrentIndex indexes into this array.
@@ -81,6 +82,12 @@ Namespace param
         ''' <summary> Set an option using the integer index of the chosen option </summary>
         Public Sub setOption(ByVal opt As Integer)
             mCurrentIndex = opt
+        End Sub
+
+        ''' <summary> An option listening to another one goes back to its first option
+        ''' ("[Select]") when that one changes, as the simulation type does for the engine. </summary>
+        Public Sub onOptionChange(ByVal msgID As String, ByVal index As Integer) Implements OptionChangeListener.onOptionChange
+            setOption(0)
         End Sub
 
         ''' <summary> Set up a list of options using an array of Strings </summary>

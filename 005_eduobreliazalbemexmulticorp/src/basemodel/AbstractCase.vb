@@ -115,15 +115,16 @@ Namespace basemodel
 #End Region
 
         ''' <summary>
-        ''' Only one rule is checked: corrosion type 2 needs flow type 0, 2 or 3. For example, type 2
-        ''' with flow 1 is inconsistent, and every other combination passes.
+        ''' Only one rule is checked: corrosion type 2 (TLC) needs flow type 0 or a gas flow, 3 or 4
+        ''' (NameList.FLOW_TYPE_OPTIONS). For example, type 2 with flow 1 is inconsistent, and every
+        ''' other combination passes.
         ''' </summary>
         Public Overrides Function areOptionsConsistent() As Boolean
             Dim corrosionType As Integer = getParameter(NameList.CORROSION_TYPE).getIntegerValue()
             Dim flowType As Integer = getParameter(NameList.FLOW_TYPE).getIntegerValue()
             Dim simuType As Integer = getParameter(NameList.SIMU_TYPE).getIntegerValue()
             Dim consistent As Boolean = True
-            If corrosionType = 2 And flowType <> 0 And Not (flowType = 2) And Not (flowType = 3) Then consistent = False
+            If corrosionType = 2 And flowType <> 0 And Not (flowType = 3) And Not (flowType = 4) Then consistent = False
             Return consistent
         End Function
 

@@ -18,6 +18,13 @@ Namespace corrosion
         End Sub
 
         ''' <summary>
+        ''' The case keeps it in its own slot, beside the corrosion model it listens to.
+        ''' </summary>
+        Public Overrides Function getModelType() As String
+            Return NameList.MODEL_NAME_LOCALIZED_CORROSION
+        End Function
+
+        ''' <summary>
         ''' It follows the point run it listens to: done when that run is done.
         ''' </summary>
         Public Overrides Function wasSimulationSuccess() As Boolean
