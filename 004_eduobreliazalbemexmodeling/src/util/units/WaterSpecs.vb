@@ -12,7 +12,8 @@ Namespace Global.edu.obrelia.zalbemex.util.units
 
     ''' <summary>
     ''' Data of the dissolved species, indexed like NameList.WATER_SPECS_LIST. Diffusion coefficients
-    ''' at infinite dilution, 25 °C (CRC Handbook); S2- and H2CO3 are estimates.
+    ''' at infinite dilution, 25 °C (CRC Handbook); S2- and H2CO3 are estimates. The totals Total HAc+Ac and
+    ''' H2S+HS+S count as the neutral acid.
     ''' </summary>
     Public Class WaterSpecs
         Public Shared Water_Species_Table As New Hashtable
@@ -31,7 +32,8 @@ Namespace Global.edu.obrelia.zalbemex.util.units
                 New WaterSpeciesElement("Na+", 22.99, 1, 0.00000000133), New WaterSpeciesElement("Cl-", 35.45, -1, 0.00000000203),
                 New WaterSpeciesElement("Ca2+", 40.078, 2, 0.000000000792), New WaterSpeciesElement("Ba2+", 137.327, 2, 0.000000000847),
                 New WaterSpeciesElement("K+", 39.098, 1, 0.00000000196), New WaterSpeciesElement("SO42-", 96.06, -2, 0.00000000107),
-                New WaterSpeciesElement("Mg2+", 24.305, 2, 0.000000000706), New WaterSpeciesElement("Sr2+", 87.62, 2, 0.000000000791)}
+                New WaterSpeciesElement("Mg2+", 24.305, 2, 0.000000000706), New WaterSpeciesElement("Sr2+", 87.62, 2, 0.000000000791),
+                New WaterSpeciesElement("Total HAc+Ac", 60.052, 0, 0.00000000121), New WaterSpeciesElement("H2S+HS+S", 34.081, 0, 0.00000000161)}
                 Water_Species_Table(e.Name) = e
             Next
             species_diff_coef = Array.ConvertAll(mNames, Function(n) getWaterSpecDiffCoef(n))
