@@ -1,0 +1,247 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class multicorpWindowShell
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(multicorpWindowShell))
+        Me.menuStrip = New System.Windows.Forms.MenuStrip()
+        Me.fileMenu = New System.Windows.Forms.ToolStripMenuItem()
+        Me.newCaseMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.openMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.saveMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.saveAsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.exportMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.fileSeparator = New System.Windows.Forms.ToolStripSeparator()
+        Me.exitMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.simulationMenu = New System.Windows.Forms.ToolStripMenuItem()
+        Me.runMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.licenceMenu = New System.Windows.Forms.ToolStripMenuItem()
+        Me.activationsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.deactivateMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.statusStrip = New System.Windows.Forms.StatusStrip()
+        Me.statusLabel = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.splitMain = New System.Windows.Forms.SplitContainer()
+        Me.splitTop = New System.Windows.Forms.SplitContainer()
+        Me.processTree = New System.Windows.Forms.TreeView()
+        Me.stateImages = New System.Windows.Forms.ImageList(Me.components)
+        Me.paramEditor = New System.Windows.Forms.TableLayoutPanel()
+        Me.traceBox = New System.Windows.Forms.TextBox()
+        Me.menuStrip.SuspendLayout()
+        Me.statusStrip.SuspendLayout()
+        Me.splitMain.Panel1.SuspendLayout()
+        Me.splitMain.Panel2.SuspendLayout()
+        Me.splitMain.SuspendLayout()
+        Me.splitTop.Panel1.SuspendLayout()
+        Me.splitTop.Panel2.SuspendLayout()
+        Me.splitTop.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'menuStrip
+        '
+        Me.menuStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.fileMenu, Me.simulationMenu, Me.licenceMenu})
+        Me.menuStrip.Location = New System.Drawing.Point(0, 0)
+        Me.menuStrip.Name = "menuStrip"
+        Me.menuStrip.Size = New System.Drawing.Size(1000, 24)
+        '
+        'fileMenu
+        '
+        Me.fileMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.newCaseMenuItem, Me.openMenuItem, Me.saveMenuItem, Me.saveAsMenuItem, Me.exportMenuItem, Me.fileSeparator, Me.exitMenuItem})
+        Me.fileMenu.Name = "fileMenu"
+        Me.fileMenu.Text = "&File"
+        '
+        'newCaseMenuItem
+        '
+        Me.newCaseMenuItem.Enabled = False
+        Me.newCaseMenuItem.Name = "newCaseMenuItem"
+        Me.newCaseMenuItem.Text = "&New case..."
+        '
+        'openMenuItem
+        '
+        Me.openMenuItem.Enabled = False
+        Me.openMenuItem.Name = "openMenuItem"
+        Me.openMenuItem.Text = "&Open..."
+        '
+        'saveMenuItem
+        '
+        Me.saveMenuItem.Enabled = False
+        Me.saveMenuItem.Name = "saveMenuItem"
+        Me.saveMenuItem.Text = "&Save"
+        '
+        'saveAsMenuItem
+        '
+        Me.saveAsMenuItem.Enabled = False
+        Me.saveAsMenuItem.Name = "saveAsMenuItem"
+        Me.saveAsMenuItem.Text = "Save &As..."
+        '
+        'exportMenuItem
+        '
+        Me.exportMenuItem.Enabled = False
+        Me.exportMenuItem.Name = "exportMenuItem"
+        Me.exportMenuItem.Text = "&Export to Excel"
+        '
+        'exitMenuItem
+        '
+        Me.exitMenuItem.Name = "exitMenuItem"
+        Me.exitMenuItem.Text = "E&xit"
+        '
+        'simulationMenu
+        '
+        Me.simulationMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.runMenuItem})
+        Me.simulationMenu.Name = "simulationMenu"
+        Me.simulationMenu.Text = "&Simulation"
+        '
+        'runMenuItem
+        '
+        Me.runMenuItem.Enabled = False
+        Me.runMenuItem.Name = "runMenuItem"
+        Me.runMenuItem.Text = "&Run"
+        '
+        'licenceMenu
+        '
+        Me.licenceMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.activationsMenuItem, Me.deactivateMenuItem})
+        Me.licenceMenu.Name = "licenceMenu"
+        Me.licenceMenu.Text = "&Licence"
+        '
+        'activationsMenuItem
+        '
+        Me.activationsMenuItem.Name = "activationsMenuItem"
+        Me.activationsMenuItem.Text = "List &activations"
+        '
+        'deactivateMenuItem
+        '
+        Me.deactivateMenuItem.Name = "deactivateMenuItem"
+        Me.deactivateMenuItem.Text = "&Deactivate this machine"
+        '
+        'statusStrip
+        '
+        Me.statusStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.statusLabel})
+        Me.statusStrip.Location = New System.Drawing.Point(0, 678)
+        Me.statusStrip.Name = "statusStrip"
+        Me.statusStrip.Size = New System.Drawing.Size(1000, 22)
+        '
+        'statusLabel
+        '
+        Me.statusLabel.Name = "statusLabel"
+        Me.statusLabel.Text = "Case commands are disabled until the licence check has passed."
+        '
+        'splitMain
+        '
+        Me.splitMain.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.splitMain.Location = New System.Drawing.Point(0, 24)
+        Me.splitMain.Name = "splitMain"
+        Me.splitMain.Orientation = System.Windows.Forms.Orientation.Horizontal
+        Me.splitMain.Panel1.Controls.Add(Me.splitTop)
+        Me.splitMain.Panel2.Controls.Add(Me.traceBox)
+        Me.splitMain.Size = New System.Drawing.Size(1000, 654)
+        Me.splitMain.SplitterDistance = 460
+        '
+        'splitTop
+        '
+        Me.splitTop.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.splitTop.Location = New System.Drawing.Point(0, 0)
+        Me.splitTop.Name = "splitTop"
+        Me.splitTop.Panel1.Controls.Add(Me.processTree)
+        Me.splitTop.Panel2.Controls.Add(Me.paramEditor)
+        Me.splitTop.Size = New System.Drawing.Size(1000, 460)
+        Me.splitTop.SplitterDistance = 300
+        '
+        'processTree
+        '
+        Me.processTree.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.processTree.HideSelection = False
+        Me.processTree.ImageList = Me.stateImages
+        Me.processTree.Name = "processTree"
+        Me.processTree.ShowNodeToolTips = True
+        '
+        'stateImages
+        '
+        Me.stateImages.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
+        Me.stateImages.ImageSize = New System.Drawing.Size(12, 12)
+        '
+        'paramEditor
+        '
+        Me.paramEditor.AutoScroll = True
+        Me.paramEditor.ColumnCount = 3
+        Me.paramEditor.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
+        Me.paramEditor.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
+        Me.paramEditor.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
+        Me.paramEditor.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.paramEditor.Name = "paramEditor"
+        '
+        'traceBox
+        '
+        Me.traceBox.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.traceBox.Font = New System.Drawing.Font("Monospace", 8.25!)
+        Me.traceBox.Multiline = True
+        Me.traceBox.Name = "traceBox"
+        Me.traceBox.ReadOnly = True
+        Me.traceBox.ScrollBars = System.Windows.Forms.ScrollBars.Both
+        Me.traceBox.WordWrap = False
+        '
+        'multicorpWindowShell
+        '
+        Me.ClientSize = New System.Drawing.Size(1000, 700)
+        Me.Controls.Add(Me.splitMain)
+        Me.Controls.Add(Me.statusStrip)
+        Me.Controls.Add(Me.menuStrip)
+        Me.MainMenuStrip = Me.menuStrip
+        Me.Name = "multicorpWindowShell"
+        Me.Text = resources.GetString("$this.Text")
+        Me.menuStrip.ResumeLayout(False)
+        Me.menuStrip.PerformLayout()
+        Me.statusStrip.ResumeLayout(False)
+        Me.statusStrip.PerformLayout()
+        Me.splitMain.Panel1.ResumeLayout(False)
+        Me.splitMain.Panel2.ResumeLayout(False)
+        Me.splitMain.Panel2.PerformLayout()
+        Me.splitMain.ResumeLayout(False)
+        Me.splitTop.Panel1.ResumeLayout(False)
+        Me.splitTop.Panel2.ResumeLayout(False)
+        Me.splitTop.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents menuStrip As System.Windows.Forms.MenuStrip
+    Friend WithEvents fileMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents newCaseMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents openMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents saveMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents saveAsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents exportMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents fileSeparator As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents exitMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents simulationMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents runMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents licenceMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents activationsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents deactivateMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents statusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents statusLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents splitMain As System.Windows.Forms.SplitContainer
+    Friend WithEvents splitTop As System.Windows.Forms.SplitContainer
+    Friend WithEvents processTree As System.Windows.Forms.TreeView
+    Friend WithEvents stateImages As System.Windows.Forms.ImageList
+    Friend WithEvents paramEditor As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents traceBox As System.Windows.Forms.TextBox
+End Class

@@ -1,0 +1,374 @@
+Imports System.IO
+Imports edu.obrelia.zalbemex.license.licensing
+Imports edu.obrelia.zalbemex.license.ui
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.modeling.observer
+Imports edu.obrelia.zalbemex.modeling.param
+Imports edu.obrelia.zalbemex.modeling.process
+Imports edu.obrelia.zalbemex.modeling.tracer
+Imports edu.obrelia.zalbemex.multicorp.basemodel
+Imports edu.obrelia.zalbemex.multicorp.corrcase
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
+Imports edu.obrelia.zalbemex.multicorp.process
+
+''' <summary>
+''' Main window: the process tree of the current case, a plain editor for the selected model's
+''' parameters, the trace panel, and the case, simulation and licence commands. The case commands
+''' stay disabled until the licence check has passed.
+''' </summary>
+Public Class multicorpWindowShell
+    Implements Traceable, ILicensingUI, SimulationDoneListener, SimulationDataListener
+
+    Private mStartFile As String
+    Private mLicenseManager As HomeGrownLicenseManager
+    Private mTraceListener As MPanelTraceListener
+    Private mEditedModel As AbstractModel
+
+    Public Sub New(Optional ByVal caseFile As String = Nothing)
+        InitializeComponent()
+        mStartFile = caseFile
+        ' One image per ProcessState value: locked, in progress, done, not required.
+        For Each c In {Color.Gray, Color.Orange, Color.Green, Color.LightBlue}
+            Dim b As New Bitmap(12, 12)
+            Using g = Graphics.FromImage(b)
+                g.Clear(c)
+            End Using
+            stateImages.Images.Add(b)
+        Next
+    End Sub
+
+#Region "Licence"
+    Private Sub multicorpWindowShell_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        mTraceListener = New MPanelTraceListener(Me)
+        Trace.Listeners.Add(mTraceListener)
+    End Sub
+
+    ''' <summary>
+    ''' The check runs once the window shows, so the registration form opens over it. Only a True
+    ''' result opens the gate.
+    ''' </summary>
+    Private Sub multicorpWindowShell_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
+        ' The manager reads no public key.
+        mLicenseManager = New HomeGrownLicenseManager(Nothing, NameList.APP_SETTINGS_FOLDER_PATH & "registration.dat", Me, NameList.Application.Name)
+        If mLicenseManager.checkAuthorization() Then
+            AbstractModel.isLicenseValid = True
+            mLicenseManager.StartPeriodicRevalidation()
+        End If
+        enableCaseCommands(AbstractModel.isLicenseValid)
+        If AbstractModel.isLicenseValid AndAlso mStartFile IsNot Nothing Then openCase(mStartFile)
+    End Sub
+
+    Private Sub enableCaseCommands(ByVal enabled As Boolean)
+        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, runMenuItem}
+            item.Enabled = enabled
+        Next
+        statusLabel.Text = If(enabled, "Licence valid.", "The licence check has not passed: case commands stay disabled.")
+    End Sub
+
+    Private Sub multicorpWindowShell_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
+        If mLicenseManager IsNot Nothing Then
+            mLicenseManager.endSession()
+            mLicenseManager.Shutdown()
+        End If
+        Trace.Listeners.Remove(mTraceListener)
+    End Sub
+
+    Public Function getRegistrationInfo(ByVal validationCallback As Func(Of User, Boolean)) As Boolean Implements ILicensingUI.getRegistrationInfo
+        Dim registered As Boolean = False
+        Using form As New RegisterForm(Function(u As User) As Boolean
+                                           registered = validationCallback(u)
+                                           Return registered
+                                       End Function)
+            form.ShowDialog(Me)
+        End Using
+        Return registered
+    End Function
+
+    ''' <summary>
+    ''' Returns the chosen button's name ("Yes", "No", "OK", "Cancel").
+    ''' </summary>
+    Public Function showMessageForInvalidSession(ByVal validityMsg As String, ByVal options As MessageOptions) As String Implements ILicensingUI.showMessageForInvalidSession
+        If InvokeRequired Then Return CStr(Invoke(New Func(Of String, MessageOptions, String)(AddressOf showMessageForInvalidSession), validityMsg, options))
+        Trace.WriteLine(validityMsg, TraceEventType.Warning.ToString)
+        Dim buttons = {MessageBoxButtons.YesNoCancel, MessageBoxButtons.YesNo, MessageBoxButtons.OK, MessageBoxButtons.OKCancel}
+        Return MessageBox.Show(validityMsg, Text, buttons(options - 1)).ToString()
+    End Function
+
+    Public Sub notifyNoInternetConnection() Implements ILicensingUI.notifyNoInternetConnection
+        MessageBox.Show("The licence server cannot be reached.", Text)
+    End Sub
+
+    Public Sub showActivations(ByVal machines As List(Of MachineInfo), ByVal seatLimit As Integer?) Implements ILicensingUI.showActivations
+        MessageBox.Show(String.Join(vbCrLf, machines.Select(Function(m) m.MachineName & " (" & m.MachineUser & "), " & m.ActivatedAt)) & vbCrLf &
+                        "Seat limit: " & If(seatLimit.HasValue, seatLimit.ToString(), "none"), Text)
+    End Sub
+
+    Public Sub notifyOfflineGracePeriod(ByVal reason As String, ByVal daysUsed As Integer, ByVal graceDays As Integer) Implements ILicensingUI.notifyOfflineGracePeriod
+        statusLabel.Text = String.Format("{0} Offline grace period: {1} of {2} days used.", reason, daysUsed, graceDays)
+    End Sub
+
+    Public Sub clearOfflineGracePeriod() Implements ILicensingUI.clearOfflineGracePeriod
+        statusLabel.Text = "Licence valid."
+    End Sub
+
+    Private Sub activationsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles activationsMenuItem.Click
+        runCommand(Sub()
+                       Dim r = mLicenseManager.listActivations()
+                       If r Is Nothing OrElse r.Activations Is Nothing Then
+                           MessageBox.Show("The licence server gave no activations.", Text)
+                       Else
+                           showActivations(r.Activations, r.SeatLimit)
+                       End If
+                   End Sub)
+    End Sub
+
+    Private Sub deactivateMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles deactivateMenuItem.Click
+        runCommand(Sub() MessageBox.Show(If(mLicenseManager.deactivateSelf().Success, "This machine has been deactivated.", "Deactivation failed."), Text))
+    End Sub
+#End Region
+
+#Region "Trace"
+    Public Sub printInfo(ByVal message As String) Implements Traceable.printInfo
+        If traceBox.IsDisposed Then Return
+        If traceBox.InvokeRequired Then
+            traceBox.BeginInvoke(New Action(Of String)(AddressOf printInfo), message)
+        Else
+            traceBox.AppendText(message & vbCrLf)
+        End If
+    End Sub
+
+    Public Sub print(ByVal msg As TraceMessage) Implements Traceable.print
+        printInfo(msg.ToString())
+    End Sub
+
+    ''' <summary>
+    ''' A failing command is reported in the trace and on the status line.
+    ''' </summary>
+    Private Sub runCommand(ByVal command As Action)
+        Try
+            command()
+        Catch ex As Exception
+            Trace.WriteLine(ex, TraceEventType.Error.ToString)
+            statusLabel.Text = ex.Message
+        End Try
+    End Sub
+#End Region
+
+#Region "Case commands"
+    Private Function currentCase() As AggregateModel
+        Dim cc As AggregateModel = DataController.getCorrosionCase()
+        If cc Is Nothing Then Throw New MulticorpException("No case is open.")
+        Return cc
+    End Function
+
+    ''' <summary>
+    ''' Makes the case the current one and shows its process tree.
+    ''' </summary>
+    Public Sub setCase(ByVal cc As AggregateModel)
+        DataController.setCorrosionCase(cc)
+        mEditedModel = Nothing
+        showProcessTree()
+        Trace.WriteLine("Case " & cc.fileManager.CaseName & " is open.", TraceEventType.Information.ToString)
+    End Sub
+
+    Private Sub openCase(ByVal file As String)
+        runCommand(Sub() setCase(New CorrosionCase(file, AggregateModel.CaseAction.OPEN)))
+    End Sub
+
+    Private Sub newCaseMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles newCaseMenuItem.Click
+        Using dialog As New SaveFileDialog With {.Title = NameList.CASE_CREATE_TITLE, .Filter = NameList.FILTER_MULTICORP_ARCHIVE}
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
+            runCommand(Sub() setCase(New CorrosionCase(Path.GetFileNameWithoutExtension(dialog.FileName), Path.GetDirectoryName(dialog.FileName) & "\", AggregateModel.CaseAction.CREATE)))
+        End Using
+    End Sub
+
+    Private Sub openMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles openMenuItem.Click
+        Using dialog As New OpenFileDialog With {.Title = NameList.CASE_OPEN_TITLE, .Filter = NameList.FILTER_MULTICORP_ARCHIVE}
+            If dialog.ShowDialog(Me) = DialogResult.OK Then openCase(dialog.FileName)
+        End Using
+    End Sub
+
+    Private Sub saveMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles saveMenuItem.Click
+        runCommand(Sub() currentCase().save(False, False))
+    End Sub
+
+    Private Sub saveAsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles saveAsMenuItem.Click
+        runCommand(Sub()
+                       If currentCase().fileManager.saveFileDialog() Then currentCase().save(False, True)
+                   End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Writes the case into a new workbook and saves it next to the case file.
+    ''' </summary>
+    Private Sub exportMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles exportMenuItem.Click
+        runCommand(Sub()
+                       Dim cc = currentCase()
+                       Dim excel As Microsoft.Office.Interop.Excel.Application = MulticorpRunner.createObject("Excel.Application")
+                       cc.fileManager.ExcelBook = excel.Workbooks.Add()
+                       cc.writeInExcel(cc.fileManager.ExcelBook.Worksheets(1), 1, 1)
+                       Dim file = Path.ChangeExtension(cc.fileManager.InputFilePath, CStr(NameList.EXCEL_FILE_EXT))
+                       cc.fileManager.ExcelBook.SaveAs(file)
+                       Trace.WriteLine("Exported to " & file, TraceEventType.Information.ToString)
+                   End Sub)
+    End Sub
+
+    Private Sub exitMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles exitMenuItem.Click
+        Close()
+    End Sub
+#End Region
+
+#Region "Simulation"
+    Private Sub runMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles runMenuItem.Click
+        runCommand(Sub()
+                       Dim model As CorrosionModel = currentCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+                       If model Is Nothing Then Throw New MulticorpException("Choose a simulation type first.")
+                       model.registerListener(Me)
+                       model.starSimulation()
+                   End Sub)
+    End Sub
+
+    Public Sub onRetriveDataFromCorrSim() Implements SimulationDataListener.onRetriveDataFromCorrSim
+        Dim model As CorrosionModel = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        BeginInvoke(New MethodInvoker(Sub() statusLabel.Text = String.Format("Simulating: time {0:G4}, corrosion rate {1:G4}", model.getSimulationTime(), model.getCorrosionRate())))
+    End Sub
+
+    Public Sub clearData() Implements SimulationDataListener.clearData
+    End Sub
+
+    ''' <summary>
+    ''' Comes from the simulation thread: the results are loaded on the window's thread.
+    ''' </summary>
+    Public Sub onSimulationFinished() Implements SimulationDoneListener.onSimulationFinished
+        BeginInvoke(New MethodInvoker(Sub() runCommand(AddressOf showResults)))
+    End Sub
+
+    Private Sub showResults()
+        Dim cc = currentCase()
+        Dim model As CorrosionModel = cc.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        If model.SimulationState <> CorrosionModel.SIMULATION_STATE.Done Then Return
+        CType(cc.getModel(NameList.MODEL_TYPE_CORROSION_RESULT), CorrosionResult).loadCurrentData()
+        For Each p In model.getParameterArray()
+            If p.IsOutput AndAlso p.HasResult Then Trace.WriteLine(p.DisplayName & " = " & p.getStringValue(), TraceEventType.Information.ToString)
+        Next
+        statusLabel.Text = "Simulation finished."
+        showProcessTree()
+    End Sub
+#End Region
+
+#Region "Process tree and parameter editor"
+    ''' <summary>
+    ''' Rebuilds the tree from the models the current case holds; the node of the edited model
+    ''' stays selected.
+    ''' </summary>
+    Public Sub showProcessTree()
+        Dim cc = currentCase()
+        processTree.BeginUpdate()
+        processTree.Nodes.Clear()
+        Dim general As New GeneralInputProcNode(NameList.MODEL_NAME_CORROSION_CASE, "General Inputs")
+        addProcNode(cc, general)
+        general.updateCorrosionTypeText()
+        general.updateFlowTypeText()
+        general.updateSimulationTypeText()
+        Dim m As AbstractModel = cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL)
+        If m IsNot Nothing Then addProcNode(m, New ModelNode(m, "Water Chemistry"))
+        m = cc.getModel(NameList.MODEL_TYPE_CONDENSATION)
+        If m IsNot Nothing Then addProcNode(m, New ModelNode(m, "Condensation"))
+        m = cc.getModel(NameList.MODEL_TYPE_FLOW_MODEL)
+        If m IsNot Nothing Then addProcNode(m, New FlowProcNode(NameList.MODEL_NAME_FLOW_MODEL, "Flow"))
+        m = cc.getModel(NameList.MODEL_NAME_PIPELINE)
+        If m IsNot Nothing AndAlso m.IsVisible Then addProcNode(m, New PipeLineProcNode(NameList.MODEL_NAME_PIPELINE, "Pipeline"))
+        m = cc.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        If m IsNot Nothing Then addProcNode(m, New SimulationProcNode(NameList.MODEL_NAME_CORROSION_MODEL, "Simulation"))
+        m = cc.getModel(NameList.MODEL_TYPE_CORROSION_RESULT)
+        If m IsNot Nothing Then addProcNode(m, New PostProcNode(NameList.MODEL_NAME_CORROSION_RESULT, "Results"))
+        processTree.ExpandAll()
+        processTree.EndUpdate()
+        If processTree.SelectedNode Is Nothing Then processTree.SelectedNode = general
+    End Sub
+
+    Private Sub addProcNode(ByVal m As AbstractModel, ByVal node As ProcessNode)
+        node.Tag = m
+        processTree.Nodes.Add(node)
+        node.buildSubProcs()
+        node.identifyNodeState()
+        node.setToolTipText()
+        If m Is mEditedModel Then processTree.SelectedNode = node
+    End Sub
+
+    Private Sub processTree_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles processTree.AfterSelect
+        Dim node = e.Node
+        While node IsNot Nothing AndAlso node.Tag Is Nothing
+            node = node.Parent
+        End While
+        If node IsNot Nothing AndAlso node.Tag IsNot mEditedModel Then showParameters(CType(node.Tag, AbstractModel))
+    End Sub
+
+    Private Sub showParameters(ByVal model As AbstractModel)
+        mEditedModel = model
+        paramEditor.SuspendLayout()
+        For Each c In paramEditor.Controls.Cast(Of Control)().ToList()
+            c.Dispose()
+        Next
+        addParameters(model)
+        paramEditor.ResumeLayout()
+    End Sub
+
+    ''' <summary>
+    ''' One row per visible parameter, in display order, then the model's groups: an option as a
+    ''' combo box, a number as a text box with its unit (set on leaving it), a check box parameter
+    ''' as a check box. Each editor is named after its parameter.
+    ''' </summary>
+    Private Sub addParameters(ByVal model As AbstractModel)
+        Dim params = model.getParameterArray()
+        Array.Sort(params, New ParameterDisplayOrderComparer())
+        For Each p In params
+            Dim editor As Control = Nothing
+            Dim unit As String = ""
+            If Not p.IsVisible Then
+            ElseIf TypeOf p Is OptionParameter Then
+                Dim op = CType(p, OptionParameter)
+                Dim combo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 220}
+                combo.Items.AddRange(op.getOptions())
+                combo.SelectedIndex = op.getOptionIndex()
+                AddHandler combo.SelectedIndexChanged, Sub(s, e) runCommand(Sub()
+                                                                               If op.onOptionChanged(s, e) Then showProcessTree() Else combo.SelectedIndex = op.getOptionIndex()
+                                                                           End Sub)
+                editor = combo
+            ElseIf TypeOf p Is CheckBoxParameter Then
+                Dim cp = CType(p, CheckBoxParameter)
+                Dim check As New CheckBox With {.CheckState = cp.CheckStates, .AutoSize = True}
+                AddHandler check.CheckedChanged, Sub() runCommand(Sub() cp.setValue(check.CheckState))
+                editor = check
+            ElseIf TypeOf p Is Parameter Then
+                Dim np = CType(p, Parameter)
+                Dim box As New TextBox With {.Text = np.getViewValue(np.getCurrentUnit()), .ReadOnly = np.IsOutput, .Width = 120}
+                AddHandler box.Leave, Sub() runCommand(Sub()
+                                                           If box.Modified Then np.setValue(Double.Parse(box.Text), np.getCurrentUnit())
+                                                           box.Text = np.getViewValue(np.getCurrentUnit())
+                                                       End Sub)
+                editor = box
+                unit = np.getCurrentUnitName()
+            End If
+            If editor IsNot Nothing Then
+                editor.Name = p.ParamName
+                editor.Enabled = p.IsEnabled
+                paramEditor.Controls.Add(New Label With {.Text = p.DisplayName, .AutoSize = True, .Anchor = AnchorStyles.Left})
+                paramEditor.Controls.Add(editor)
+                paramEditor.Controls.Add(New Label With {.Text = unit, .AutoSize = True, .Anchor = AnchorStyles.Left})
+            End If
+        Next
+        For Each g In model.getParamGroups()
+            If g.IsVisible Then
+                Dim header As New Label With {.Text = g.DisplayName, .Font = New Font(Font, FontStyle.Bold), .AutoSize = True}
+                paramEditor.Controls.Add(header)
+                paramEditor.SetColumnSpan(header, 3)
+                addParameters(g)
+            End If
+        Next
+    End Sub
+#End Region
+
+End Class
