@@ -50,6 +50,4 @@ Public Class MulticorpRunner
 
     End Sub
 
-
-
 End Class

@@ -10,6 +10,8 @@ Namespace basemodel
             Unknown = -1
             [New] = 1
             Existing = 2
+            CREATE = [New]
+            OPEN = Existing
         End Enum
 
         Protected language As String
@@ -47,6 +49,15 @@ Namespace basemodel
             ' A node without a "language" attribute makes Attribute return Nothing, so .Value
             ' throws.
             language = Me.mInputXmlNode.Attribute("language").Value
+        End Sub
+
+        ''' <summary>
+        ''' The counterpart of readLanguage: the language field and the attribute of the case element
+        ''' read follow CASE_LANGUAGE.
+        ''' </summary>
+        Protected Sub makeLanguageXMLAttribute()
+            language = getParameter(globalresources.NameList.CASE_LANGUAGE).getStringValue
+            If mInputXmlNode IsNot Nothing Then mInputXmlNode.SetAttributeValue("language", language)
         End Sub
         Public Overrides Function getModelType() As String
         End Function

@@ -66,6 +66,7 @@ Public MustInherit Class AbstractParameter
         Prefix
         Infix
         Suffix
+        LeadOnly = Infix
     End Enum
     'choosing between the default setting and 
     'what the user has specive on input for each
@@ -665,6 +666,12 @@ Public MustInherit Class AbstractParameter
     Public Overridable Sub setAsInput()
         IsOutput = False
         Me.notifyParamTypeChangeListeners()
+    End Sub
+
+    ''' <summary>
+    ''' Only a numeric Parameter follows another parameter; the base class keeps no link.
+    ''' </summary>
+    Public Overridable Sub setDependingParam(ByVal name As String)
     End Sub
 
     ''' <summary>

@@ -90,6 +90,9 @@ Public Class CorrosionCase
             'Create dir for the new a new CorrosionCase instance
             fileManager.createDirectory()
 
+            '-- A new case starts from the default document
+            readDefaultValue()
+
             'Use initialize method to load the cases
             initialize(fileManager.InputFilePath, action)
             listenToOptionParamters()
@@ -439,9 +442,9 @@ Public Class CorrosionCase
             End If
 
             ' The corrosion factory takes the corrosion type as an argument. For simulation option
-            ' 3 the corrosion model is therefore rebuilt; other options keep the existing model
-            ' and only re-listen above.
-            If getParameter(NameList.SIMU_TYPE).getIntegerValue = 3 Then
+            ' 1 (point model) the corrosion model is therefore rebuilt; other options keep the
+            ' existing model and only re-listen above.
+            If getParameter(NameList.SIMU_TYPE).getIntegerValue = 1 Then
                 onSimulationTypeChanged()
             End If
 
@@ -856,7 +859,7 @@ Public Class CorrosionCase
                 End If
 
                 '-- Create pipe line model
-                If (getParameter(NameList.SIMU_TYPE).getIntegerValue = 5) Then
+                If (getParameter(NameList.SIMU_TYPE).getIntegerValue = 3) Then
                     If mPipelineModel Is Nothing Then
                         Dim pipeLineFactory As PipeLineFactory = AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.PIPELINE)
                         mPipelineModel = pipeLineFactory.createModel(Me)
@@ -937,7 +940,7 @@ Public Class CorrosionCase
         Select Case getParameter(NameList.FLOW_TYPE).getIntegerValue
             Case 0
                 Return Nothing
-            Case 5
+            Case 1
                 Return ProtoManager.getProtoManager.getModel(NameList.MODEL_NAME_SINGLE_PHASE_FLOW)
             Case 3
                 Return ProtoManager.getProtoManager.getModel(NameList.MODEL_NAME_GAS_LIQUID_MODEL)
@@ -981,9 +984,9 @@ Public Class CorrosionCase
     End Function
 
     ''' <summary>
-    ''' Maps the simulation engine and simulation type to a result class. Engine 2 gives
-    ''' FreePostProcessingResult for simulation options 0 and 1. Unknown engines or options give
-    ''' Nothing, and readSubModels then skips the result.
+    ''' Maps the simulation engine and simulation type to a result class. Engine 2 (FREECORP, another
+    ''' version whose FreePostProcessingResult is not here) gives no result. Unknown engines or options
+    ''' give Nothing, and readSubModels then skips the result.
     ''' </summary>
     Private Function genCorrosionResultByType() As CorrosionResult
         '-- Create result according to case type and simulation engine type
@@ -995,11 +998,11 @@ Public Class CorrosionCase
                 Select Case getParameter(NameList.SIMU_TYPE).getIntegerValue
                     Case 0
                         Return Nothing
-                    Case 3
+                    Case 1
                         Return New SinglePointModelResult(Me)
-                    Case 4
+                    Case 2
                         Return New MultiplexModelResult(Me)
-                    Case 5
+                    Case 3
                         Return New LineModelResult(Me)
                     Case Else
                         Return Nothing
@@ -1010,9 +1013,9 @@ Public Class CorrosionCase
                     Case 2
                         Return Nothing
                     Case 1
-                        Return New FreePostProcessingResult(Me)
+                        Return Nothing
                     Case 0
-                        Return New FreePostProcessingResult(Me)
+                        Return Nothing
                     Case Else
                         Return Nothing
                 End Select
@@ -1060,7 +1063,7 @@ Public Class CorrosionCase
     ''' composition, flow, condensation and corrosion sections. Each section is written only when
     ''' its option is selected.
     ''' </summary>
-    Public Overrides Sub writeCaseFile(ByRef fStream As IO.StreamWriter)
+    Public Overrides Sub writeCaseFile(ByRef fStream As System.IO.StreamWriter)
 
         MyBase.writeCaseFile(fStream)
 
