@@ -342,10 +342,11 @@ Public Class DataController
     End Function
 
     ''' <summary>
-    ''' Each call registers the case under a fresh ID and a new temp folder, and makes it the
-    ''' current case.
+    ''' Registers the case under a fresh ID and a new temp folder, and makes it the current case; a
+    ''' case registered already (an opened case reads its file in its temp folder) only becomes current.
     ''' </summary>
     Public Shared Sub setCorrosionCase(ByVal cc As AggregateModel)
+        If cc.fileManager.CaseID IsNot Nothing AndAlso caseList(cc.fileManager.CaseID) Is cc Then setCurrentCaseID(cc.fileManager.CaseID) : Return
         Dim caseID = generateCaseID(cc.fileManager.CaseName)
         caseList.Add(caseID, cc)
         cc.fileManager.mtempFolderPath = createTempFolder(caseID)

@@ -299,7 +299,7 @@ Namespace globalresources
 
                 'get the output file name
                 Dim outputFile As String() = getTempFilePathByType("*.output")
-                If outputFile.Length <> 0 Then
+                If outputFile IsNot Nothing Then
                     ' Splits on "/" and "." and keeps the next-to-last piece, which is the path
                     ' without its extension: "C:\tmp\run_vb_A.output" gives "C:\tmp\run_vb_A".
                     ' Backslashes are not split, so the directory stays, and the value still

@@ -45,25 +45,31 @@ Public Class CorrosionCase
     '-- For Loading Case
     Sub New(ByVal caseFileName As String, ByVal action As Integer)
         ' Splits the full file name into the case directory and the case name. For example,
-        ' "D:\Cases\ProjA\Case1" plus the input extension gives casePath "D:\Cases" and case name
-        ' "Case1". The name needs at least two backslash-separated parts, or the index
-        ' result.Count - 2 is out of range.
+        ' "D:\Cases\ProjA\Case1.mcorp" gives casePath "D:\Cases\ProjA\" and case name "Case1"; an
+        ' input file keeps its extension, which getInputStream looks for.
         Try
 
             'Extract casePath and caseName from input caseFileName
             Dim result As String() = caseFileName.Split("\"c)
 
-            'Take only last two parts (project name and case name)
-            Dim sub_path As String = "\" & result(result.Count - 2) & "\" & result(result.Count - 1)
+            'Take only the last part (the file name)
+            Dim sub_path As String = result(result.Count - 1)
 
             'Extract casePath
             Dim casePath As String = caseFileName.Replace(sub_path, "")
 
             'Extract caseName
-            Dim newCaseName As String = result(result.Count - 1).Replace(NameList.MULTICORP_INPUT_FILE_EXT, "")
+            Dim newCaseName As String = result(result.Count - 1).Replace(NameList.MULTICORP_ARCHIVE_FILE_EXT, "")
 
             'Set fileStructure and other file manager members
             fileManager.setFileStructure(newCaseName, casePath)
+
+            '-- An opened case starts from the default document and reads its file in its own temp folder
+            readDefaultValue()
+            DataController.setCorrosionCase(Me)
+            Dim inputDoc As Xml.Linq.XDocument = fileManager.getInputStream()
+            If inputDoc Is Nothing Then Throw New MulticorpException(Messages.ERR_FAILED_TO_CREATE_CORROSIONCASE)
+            readInputValue(inputDoc)
 
             'Use initialize method to load the cases
             initialize(caseFileName, action)

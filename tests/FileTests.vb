@@ -1,0 +1,95 @@
+Imports System.IO
+Imports System.Xml.Linq
+Imports edu.obrelia.zalbemex
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.multicorp.corrcase
+Imports edu.obrelia.zalbemex.multicorp.prototype
+Imports Xunit
+
+''' <summary>The shipped default document, case files and the Excel export.</summary>
+Public Class FileTests
+
+    ' The code joins paths with "\" (MONO_IOMAP=all maps them).
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "mcfiles", Guid.NewGuid().ToString("N")) & "\"
+
+    Public Sub New()
+        AbstractModel.isLicenseValid = True
+        DataController.setupUnitSystem()
+        DataController.loadSettings()
+    End Sub
+
+    ''' <summary>A new case with defaults: flow, corrosion and simulation type chosen, 25 °C, 2 m³/d water.</summary>
+    Private Function NewCase() As CorrosionCase
+        Dim cc As New CorrosionCase("Case1", dir, AggregateModel.CaseAction.CREATE)
+        DataController.setCorrosionCase(cc)
+        cc.selectFlowType(1, False)
+        cc.selectCorrosionType(1)
+        cc.selectSimulationType(1, False)
+        cc.getParameter(NameList.TEMPERATURE).setValue(25.0)
+        cc.getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.WATER_FLOW_RATE).setValue(2.0)
+        Return cc
+    End Function
+
+    <Fact>
+    Public Sub EveryModelOfTheDefaultDocumentBuildsWithItsParameters()
+        ' The corrosion models read the current case when they are built.
+        DataController.setCorrosionCase(New CorrosionCase("Case1", dir, AggregateModel.CaseAction.CREATE))
+        For Each m In DataController.getDefaultXDoc().Root.Elements("Model")
+            Dim model As AbstractModel = ProtoManager.getProtoManager().getModel(m.@name)
+            Assert.Equal(m.@className, model.GetType().FullName)
+            For Each p In m.Elements("Parameter")
+                Assert.True(model.getParameter(p.@name) IsNot Nothing, m.@name & ": " & p.@name)
+            Next
+            For Each g In m.Elements().Where(Function(e) e.Name = "ParamGroup" OrElse e.Name = "ParamTable")
+                Assert.NotNull(model.getParamGroup(g.@name))
+                For Each p In g.Elements("Parameter")
+                    Assert.NotNull(model.getParameter(g.@name, p.@name))
+                Next
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ACaseSavedToAnArchiveOrAsItsInputReadsBackEqual()
+        Dim cc = NewCase()
+        cc.save(False, False)
+        Dim archive = dir & "Case1" & NameList.MULTICORP_ARCHIVE_FILE_EXT
+        Dim input = dir & "Case1" & NameList.MULTICORP_INPUT_FILE_EXT
+        File.Copy(Directory.GetFiles(cc.fileManager.mtempFolderPath, "*.mcinput").Single(), input)
+
+        For Each file In {archive, input}
+            Dim reopened As New CorrosionCase(file, AggregateModel.CaseAction.OPEN)
+            Assert.Equal(25.0, reopened.getParameter(NameList.TEMPERATURE).getDoubleValue(), 6)
+            Assert.Equal(1, reopened.getParameter(NameList.SIMU_TYPE).getIntegerValue())
+            Assert.Equal(2.0, reopened.getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.WATER_FLOW_RATE).getDoubleValue(), 6)
+            Assert.Equal(cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(),
+                         reopened.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(), 6)
+            Assert.Equal("MulticorpModel", reopened.getModel(NameList.MODEL_TYPE_CORROSION_MODEL).GetType().Name)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatIsNoCaseDoesNotOpen()
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(dir & "notes.mcinput", "no case")
+        Assert.Throws(Of MulticorpException)(Function() New CorrosionCase(dir & "notes.mcinput", AggregateModel.CaseAction.OPEN))
+    End Sub
+
+    <Fact>
+    Public Sub TheExportWritesTheCaseInputsIntoAWorkbookNextToTheCase()
+        Dim cc = NewCase()
+        Dim excel As Microsoft.Office.Interop.Excel.Application = MulticorpRunner.createObject("Excel.Application")
+        cc.fileManager.ExcelBook = excel.Workbooks.Add()
+        cc.writeInExcel(cc.fileManager.ExcelBook.Worksheets(1), 1, 1)
+        Dim book = Path.ChangeExtension(cc.fileManager.InputFilePath, CStr(NameList.EXCEL_FILE_EXT))
+        cc.fileManager.ExcelBook.SaveAs(book)
+
+        Dim cells = XDocument.Load(book).Descendants().Where(Function(e) e.Name.LocalName = "Data").Select(Function(e) e.Value).ToList()
+        Assert.Contains("Case1", cells)
+        Assert.Contains(cc.getParameter(NameList.TEMPERATURE).DisplayName, cells)
+        Assert.Contains("25", cells)
+    End Sub
+
+End Class
