@@ -1,10 +1,13 @@
 Imports System.IO
+Imports System.Threading
 Imports System.Xml.Linq
 Imports edu.obrelia.zalbemex
 Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.corrcase
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
 Imports edu.obrelia.zalbemex.multicorp.prototype
 Imports Xunit
 
@@ -20,7 +23,7 @@ Public Class FileTests
         DataController.loadSettings()
     End Sub
 
-    ''' <summary>A new case with defaults: flow, corrosion and simulation type chosen, 25 °C, 2 m³/d water.</summary>
+    ''' <summary>A new case with defaults: flow, corrosion and simulation type chosen, 25 °C, pH 5.5, 2 m³/d water.</summary>
     Private Function NewCase() As CorrosionCase
         Dim cc As New CorrosionCase("Case1", dir, AggregateModel.CaseAction.CREATE)
         DataController.setCorrosionCase(cc)
@@ -29,6 +32,7 @@ Public Class FileTests
         cc.selectSimulationType(1, False)
         cc.getParameter(NameList.TEMPERATURE).setValue(25.0)
         cc.getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.WATER_FLOW_RATE).setValue(2.0)
+        cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).setValue(5.5)
         Return cc
     End Function
 
@@ -41,6 +45,7 @@ Public Class FileTests
             Assert.Equal(m.@className, model.GetType().FullName)
             For Each p In m.Elements("Parameter")
                 Assert.True(model.getParameter(p.@name) IsNot Nothing, m.@name & ": " & p.@name)
+                If p.@className.EndsWith(".param.Parameter") Then Assert.Equal(Double.Parse(p.@defaultValue, Globalization.CultureInfo.InvariantCulture), model.getParameter(p.@name).getDoubleValue(), 6)
             Next
             For Each g In m.Elements().Where(Function(e) e.Name = "ParamGroup" OrElse e.Name = "ParamTable")
                 Assert.NotNull(model.getParamGroup(g.@name))
@@ -64,8 +69,7 @@ Public Class FileTests
             Assert.Equal(25.0, reopened.getParameter(NameList.TEMPERATURE).getDoubleValue(), 6)
             Assert.Equal(1, reopened.getParameter(NameList.SIMU_TYPE).getIntegerValue())
             Assert.Equal(2.0, reopened.getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.WATER_FLOW_RATE).getDoubleValue(), 6)
-            Assert.Equal(cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(),
-                         reopened.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(), 6)
+            Assert.Equal(5.5, reopened.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(), 6)
             Assert.Equal("MulticorpModel", reopened.getModel(NameList.MODEL_TYPE_CORROSION_MODEL).GetType().Name)
         Next
     End Sub
@@ -78,18 +82,29 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Public Sub TheExportWritesTheCaseInputsIntoAWorkbookNextToTheCase()
+    Public Sub TheExportWritesTheCaseInputsAndResultsIntoAWorkbookNextToTheCase()
         Dim cc = NewCase()
+        Dim run As CorrosionModel = cc.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        MulticorpEngine.Engine.StepDelay = 0
+        run.starSimulation()
+        SpinWait.SpinUntil(Function() run.SimulationState = CorrosionModel.SIMULATION_STATE.Done, 30000)
+        CType(cc.getModel(NameList.MODEL_TYPE_CORROSION_RESULT), CorrosionResult).loadCurrentData()
         Dim excel As Microsoft.Office.Interop.Excel.Application = MulticorpRunner.createObject("Excel.Application")
         cc.fileManager.ExcelBook = excel.Workbooks.Add()
         cc.writeInExcel(cc.fileManager.ExcelBook.Worksheets(1), 1, 1)
         Dim book = Path.ChangeExtension(cc.fileManager.InputFilePath, CStr(NameList.EXCEL_FILE_EXT))
         cc.fileManager.ExcelBook.SaveAs(book)
 
-        Dim cells = XDocument.Load(book).Descendants().Where(Function(e) e.Name.LocalName = "Data").Select(Function(e) e.Value).ToList()
-        Assert.Contains("Case1", cells)
-        Assert.Contains(cc.getParameter(NameList.TEMPERATURE).DisplayName, cells)
-        Assert.Contains("25", cells)
+        Dim ss As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
+        Dim sheets = XDocument.Load(book).Descendants(ss + "Worksheet").ToDictionary(Function(w) w.Attribute(ss + "Name").Value,
+                                                                                    Function(w) w.Descendants(ss + "Data").Select(Function(d) d.Value).ToList())
+        Assert.Contains("Case1", sheets("Sheet1"))
+        Assert.Contains(cc.getParameter(NameList.TEMPERATURE).DisplayName, sheets("Sheet1"))
+        Assert.Contains("25", sheets("Sheet1"))
+        ' SIM DATA: the header, the units, then time and corrosion rate of each step.
+        Dim data = sheets(NameList.SIM_DATA_PREFIX)
+        Assert.Equal({NameList.SIMU_TIME, NameList.CORROSION_RATE}, data.Take(2))
+        Assert.InRange(Double.Parse(data(data.IndexOf("mm/y") + 2), Globalization.CultureInfo.InvariantCulture), 0.1, 20.0)
     End Sub
 
 End Class

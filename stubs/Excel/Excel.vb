@@ -230,7 +230,10 @@ Public Class Range
         mSheet = sheet : mRow1 = row1 : mCol1 = col1 : mRow2 = row2 : mCol2 = col2
     End Sub
 
-    ''' <summary>Reads the top-left cell; a write fills every cell of the range (Nothing clears).</summary>
+    ''' <summary>
+    ''' Reads the top-left cell; a write fills every cell of the range (Nothing clears), a
+    ''' one-dimensional array its columns from the first element on, as Excel does.
+    ''' </summary>
     Public Property Value As Object
         Get
             Dim v As Object = Nothing
@@ -240,7 +243,8 @@ Public Class Range
         Set(v As Object)
             For r = mRow1 To mRow2
                 For c = mCol1 To mCol2
-                    If v Is Nothing Then mSheet.mValues.Remove(Worksheet.Key(r, c)) Else mSheet.mValues(Worksheet.Key(r, c)) = v
+                    Dim a = TryCast(v, Array), x = If(a Is Nothing, v, If(c - mCol1 < a.Length, a.GetValue(c - mCol1), Nothing))
+                    If x Is Nothing Then mSheet.mValues.Remove(Worksheet.Key(r, c)) Else mSheet.mValues(Worksheet.Key(r, c)) = x
                 Next
             Next
         End Set
