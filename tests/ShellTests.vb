@@ -15,8 +15,9 @@ Public Class ShellTests
     Public Sub CaseCommandsStayDisabledWhileTheGateIsClosed()
         AbstractModel.isLicenseValid = False
         Using w As New multicorpWindowShell()
+            Dim items = w.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)())
             For Each name In {"newCaseMenuItem", "openMenuItem", "saveMenuItem", "saveAsMenuItem", "exportMenuItem", "runMenuItem"}
-                Assert.False(w.MainMenuStrip.Items.Find(name, True).Single().Enabled)
+                Assert.False(items.Single(Function(i) i.Name = name).Enabled)
             Next
             Assert.Contains("licence", w.Controls.OfType(Of StatusStrip)().Single().Items(0).Text)
         End Using

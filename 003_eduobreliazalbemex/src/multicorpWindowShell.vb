@@ -286,7 +286,11 @@ Public Class multicorpWindowShell
         If m IsNot Nothing Then addProcNode(m, New PostProcNode(NameList.MODEL_NAME_CORROSION_RESULT, "Results"))
         processTree.ExpandAll()
         processTree.EndUpdate()
-        If processTree.SelectedNode Is Nothing Then processTree.SelectedNode = general
+        If processTree.SelectedNode Is Nothing Then
+            processTree.SelectedNode = general
+            ' Without a window handle the tree raises no AfterSelect.
+            If mEditedModel IsNot cc Then showParameters(cc)
+        End If
     End Sub
 
     Private Sub addProcNode(ByVal m As AbstractModel, ByVal node As ProcessNode)
