@@ -270,10 +270,11 @@ Public MustInherit Class AbstractModel
         Return g
     End Function
 
-    ''' <summary>Not sorted by display order.</summary>
+    ''' <summary>In display order, which is also the order of a table's rows (e.g. a pipeline's sections).</summary>
     Public Function getParamGroups() As ParamGroup()
         Dim groups(mParamGroupsHashTable.Count - 1) As ParamGroup
         mParamGroupsHashTable.Values.CopyTo(groups, 0)
+        Array.Sort(groups, New ParameterGroupDisplayOrderComparer())
         Return groups
     End Function
 

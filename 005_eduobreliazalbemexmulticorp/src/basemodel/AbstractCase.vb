@@ -506,7 +506,19 @@ Namespace basemodel
             Write("Finish calculation of combined models.", TraceEventType.Stop.ToString)
         End Sub
 
+        ''' <summary>
+        ''' One group of the corrosion model per model of the case's conditions, holding a range
+        ''' parameter (hidden until chosen) for each numeric input.
+        ''' </summary>
         Public Sub collectVaryingParameters(mDoubleParamGroupList As List(Of ParamGroup))
+            For Each m As AbstractModel In New AbstractModel() {Me, mCompositionModel, mFlowModel}
+                If m Is Nothing Then Continue For
+                Dim g As New ParamGroup(mCorrosionModel, m.DisplayName & "(V)")
+                For Each p As AbstractParameter In m.getAllParameters()
+                    If TypeOf p Is Parameter AndAlso Not p.IsOutput Then g.addParameter(New LinearRangeParameter(g, CType(p, Parameter)) With {.IsVisible = False})
+                Next
+                mDoubleParamGroupList.Add(g)
+            Next
         End Sub
 
         Public Function isTLCSelected() As Boolean

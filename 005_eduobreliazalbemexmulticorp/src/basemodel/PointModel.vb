@@ -223,6 +223,8 @@ Namespace basemodel
         ''' </summary>
         Public Overrides Sub starSimulation()
             Try
+                ' As MultiPlexModel does: a model that is not ready starts no run.
+                If Not isReadyForSimulation(True) Then Return
                 MyBase.starSimulation()
                 thdRunSimu = New Thread(AddressOf simulate)
                 thdRunSimu.Start()
@@ -625,6 +627,7 @@ Namespace basemodel
 
         Public Overrides Function isCorrosionPossible(Optional ByVal showError As Boolean = True) As Boolean
             Dim flow As FlowModel = CType(Me.mCorrosionCase.getModel(NameList.MODEL_NAME_FLOW_MODEL), FlowModel)
+            If flow Is Nothing Then Throw New MulticorpException("Flow model is not ready.")
             Dim flowRegimeOK As Boolean = flow.isWaterWetting
             ' When the flow regime is not water wetting the model is never ready, and the warning
             ' is traced only when showError is set.

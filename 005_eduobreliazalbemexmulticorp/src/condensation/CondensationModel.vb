@@ -53,6 +53,19 @@ Namespace condensation
             Return Math.Max(0, kg * (vapourDensity(tb) - vapourDensity(ti))) * 1000
         End Function
 
+        ''' <summary>
+        ''' The water condensing at the wall: a copy of the case's chemistry, calculated as condensed water
+        ''' by the composition model's TLCCalculate (called late-bound: its part builds on this one).
+        ''' </summary>
+        Public Overrides Function getComposition() As ChemistryModel
+            Dim bulk As ChemistryModel = mCorrosionCase.getModel(NameList.MODEL_NAME_COMPOSITION)
+            mTLCCompositionModel = bulk.Clone()
+            ' The copy registered itself as the case's chemistry; the case keeps its own.
+            mCorrosionCase.setModel(NameList.MODEL_NAME_COMPOSITION, bulk)
+            CObj(mTLCCompositionModel).TLCCalculate()
+            Return mTLCCompositionModel
+        End Function
+
         ''' <summary>Saturated water vapour in kg/m³ at tK kelvin (ideal gas).</summary>
         Private Shared Function vapourDensity(ByVal tK As Double) As Double
             Return ChemCalc.H2Opressure(tK) * 100000.0 * 0.018015 / (ChemCalc.R * tK)

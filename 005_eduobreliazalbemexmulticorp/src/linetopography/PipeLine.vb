@@ -360,7 +360,7 @@ Namespace linetopography
         ''' <remarks></remarks>
         Public Overrides Sub autoCalculate()
             'doing flowmodel Auto Calculation
-            DataController.getCorrosionCase().getModel(NameList.MODEL_NAME_FLOW_MODEL).autoCalculate()
+            DataController.getCorrosionCase().getModel(NameList.MODEL_NAME_FLOW_MODEL)?.autoCalculate()
             'pipeline only do calculation
             calculating()
         End Sub

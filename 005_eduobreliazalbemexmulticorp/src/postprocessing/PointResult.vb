@@ -18,7 +18,7 @@ Namespace Global.edu.obrelia.zalbemex.modeling.Results
         ''' </summary>
         Public Function getNonGraphvalue(ByVal name As String) As String
             Dim v As String = Nothing
-            mValues.TryGetValue(name, v)
+            mValues.TryGetValue(name.Trim(), v)
             Return v
         End Function
 

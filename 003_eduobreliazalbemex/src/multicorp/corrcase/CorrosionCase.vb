@@ -980,7 +980,7 @@ Public Class CorrosionCase
     End Function
 
     Public Overrides Function makeNewPointModel() As PointModel
-        Return ProtoManager.getProtoManager.getModel(NameList.MODEL_NAME_FREECORP)
+        Return ProtoManager.getProtoManager.getModel(NameList.MODEL_NAME_MULTICORP)
     End Function
 
     ''' <summary>
