@@ -161,6 +161,7 @@ Partial Class multicorpWindowShell
         Me.splitTop.Location = New System.Drawing.Point(0, 0)
         Me.splitTop.Name = "splitTop"
         Me.splitTop.Panel1.Controls.Add(Me.processTree)
+        Me.splitTop.Panel2.AutoScroll = True
         Me.splitTop.Panel2.Controls.Add(Me.paramEditor)
         Me.splitTop.Size = New System.Drawing.Size(1000, 460)
         Me.splitTop.SplitterDistance = 300
@@ -169,8 +170,10 @@ Partial Class multicorpWindowShell
         '
         Me.processTree.Dock = System.Windows.Forms.DockStyle.Fill
         Me.processTree.HideSelection = False
+        Me.processTree.ImageIndex = 0
         Me.processTree.ImageList = Me.stateImages
         Me.processTree.Name = "processTree"
+        Me.processTree.SelectedImageIndex = 0
         Me.processTree.ShowNodeToolTips = True
         '
         'stateImages
@@ -180,12 +183,12 @@ Partial Class multicorpWindowShell
         '
         'paramEditor
         '
-        Me.paramEditor.AutoScroll = True
+        Me.paramEditor.AutoSize = True
         Me.paramEditor.ColumnCount = 3
         Me.paramEditor.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
         Me.paramEditor.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
         Me.paramEditor.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
-        Me.paramEditor.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.paramEditor.Dock = System.Windows.Forms.DockStyle.Top
         Me.paramEditor.Name = "paramEditor"
         '
         'traceBox

@@ -25,6 +25,7 @@ Public Class multicorpWindowShell
     Private mLicenseManager As HomeGrownLicenseManager
     Private mTraceListener As MPanelTraceListener
     Private mEditedModel As AbstractModel
+    Private mBuildingTree As Boolean
 
     Public Sub New(Optional ByVal caseFile As String = Nothing)
         InitializeComponent()
@@ -173,8 +174,11 @@ Public Class multicorpWindowShell
         Trace.WriteLine("Case " & cc.fileManager.CaseName & " is open.", TraceEventType.Information.ToString)
     End Sub
 
+    ''' <summary>
+    ''' The case splits its file name at "\": the folder is joined to the name with it, as for a new case.
+    ''' </summary>
     Private Sub openCase(ByVal file As String)
-        runCommand(Sub() setCase(New CorrosionCase(file, AggregateModel.CaseAction.OPEN)))
+        runCommand(Sub() setCase(New CorrosionCase(Path.GetDirectoryName(Path.GetFullPath(file)) & "\" & Path.GetFileName(file), AggregateModel.CaseAction.OPEN)))
     End Sub
 
     Private Sub newCaseMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles newCaseMenuItem.Click
@@ -239,21 +243,21 @@ Public Class multicorpWindowShell
     End Sub
 
     ''' <summary>
-    ''' Comes from the simulation thread: the results are loaded on the window's thread.
+    ''' Comes from the simulation thread, also when a run stops: only a finished run's results are
+    ''' loaded, on the window's thread.
     ''' </summary>
     Public Sub onSimulationFinished() Implements SimulationDoneListener.onSimulationFinished
-        BeginInvoke(New MethodInvoker(Sub() runCommand(AddressOf showResults)))
+        Dim model As CorrosionModel = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        If model.SimulationState = CorrosionModel.SIMULATION_STATE.Done Then BeginInvoke(New MethodInvoker(Sub() runCommand(AddressOf showResults)))
     End Sub
 
     Private Sub showResults()
         Dim cc = currentCase()
         Dim model As CorrosionModel = cc.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
-        If model.SimulationState <> CorrosionModel.SIMULATION_STATE.Done Then Return
         CType(cc.getModel(NameList.MODEL_TYPE_CORROSION_RESULT), CorrosionResult).loadCurrentData()
         For Each p In model.getParameterArray()
             If p.IsOutput AndAlso p.HasResult Then Trace.WriteLine(p.DisplayName & " = " & p.getStringValue(), TraceEventType.Information.ToString)
         Next
-        statusLabel.Text = "Simulation finished."
         showProcessTree()
     End Sub
 #End Region
@@ -265,7 +269,12 @@ Public Class multicorpWindowShell
     ''' </summary>
     Public Sub showProcessTree()
         Dim cc = currentCase()
+        mBuildingTree = True
         processTree.BeginUpdate()
+        ' The old nodes stop listening to their models: out of the tree they have no TreeView.
+        For Each n As TreeNode In processTree.Nodes
+            CType(n.Tag, AbstractModel).removeListener(n)
+        Next
         processTree.Nodes.Clear()
         Dim general As New GeneralInputProcNode(NameList.MODEL_NAME_CORROSION_CASE, "General Inputs")
         addProcNode(cc, general)
@@ -286,11 +295,11 @@ Public Class multicorpWindowShell
         If m IsNot Nothing Then addProcNode(m, New PostProcNode(NameList.MODEL_NAME_CORROSION_RESULT, "Results"))
         processTree.ExpandAll()
         processTree.EndUpdate()
-        If processTree.SelectedNode Is Nothing Then
-            processTree.SelectedNode = general
-            ' Without a window handle the tree raises no AfterSelect.
-            If mEditedModel IsNot cc Then showParameters(cc)
-        End If
+        mBuildingTree = False
+        Dim selected As TreeNode = If(processTree.Nodes.Cast(Of TreeNode)().FirstOrDefault(Function(n) n.Tag Is mEditedModel), general)
+        processTree.SelectedNode = selected
+        ' Without a window handle the tree raises no AfterSelect.
+        If selected.Tag IsNot mEditedModel Then showParameters(CType(selected.Tag, AbstractModel))
     End Sub
 
     Private Sub addProcNode(ByVal m As AbstractModel, ByVal node As ProcessNode)
@@ -299,10 +308,10 @@ Public Class multicorpWindowShell
         node.buildSubProcs()
         node.identifyNodeState()
         node.setToolTipText()
-        If m Is mEditedModel Then processTree.SelectedNode = node
     End Sub
 
     Private Sub processTree_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles processTree.AfterSelect
+        If mBuildingTree Then Return
         Dim node = e.Node
         While node IsNot Nothing AndAlso node.Tag Is Nothing
             node = node.Parent
