@@ -6,6 +6,8 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.Json
 Imports edu.obrelia.zalbemex.license.licensing
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.multicorp.corrcase
 Imports Xunit
 
 Public Class LicensingTests
@@ -82,8 +84,10 @@ Public Class LicenseManagerTests
     <Fact>
     Public Sub ValidatingASavedRegistrationIsRefused()
         Dim manager = SavedRegistration()
+        AbstractModel.isLicenseValid = False
         Assert.False(manager.checkAuthorization())
         Assert.False(manager.IsSessionValid)
+        Assert.Throws(Of MulticorpException)(Function() New CorrosionCase())
         Assert.True(Saw("POST /api/v1/mc5/validate"))
         Assert.StartsWith("License not valid.", Assert.Single(ui.Messages))
     End Sub
