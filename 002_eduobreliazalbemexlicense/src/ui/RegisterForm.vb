@@ -63,7 +63,7 @@ Public Class RegisterForm
 
         Else
             enableDisbaleInput(True)
-            MessageBox.Show("Registration failed! Please check your internet connection or try again later.")
+            Me.Invoke(Sub() MessageBox.Show(Me, "Registration failed! Please check your internet connection or try again later."))
         End If
 
     End Sub
