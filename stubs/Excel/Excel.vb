@@ -19,29 +19,14 @@ End Class
 
 Public Class Workbooks
     Private ReadOnly mApp As Application
-    Private ReadOnly mBooks As New List(Of Workbook)
 
     Friend Sub New(app As Application)
         mApp = app
     End Sub
 
     Public Function Add(Optional Template As Object = Nothing) As Workbook
-        Dim b As New Workbook(mApp)
-        mBooks.Add(b)
-        Return b
+        Return New Workbook(mApp)
     End Function
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return mBooks.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(index As Integer) As Workbook
-        Get
-            Return mBooks(index - 1)
-        End Get
-    End Property
 End Class
 
 Public Class Workbook
@@ -158,12 +143,6 @@ Public Class Sheets
         Return s
     End Function
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return mSheets.Count
-        End Get
-    End Property
-
     ''' <summary>A sheet by 1-based position or by name.</summary>
     Default Public ReadOnly Property Item(index As Object) As Worksheet
         Get
@@ -231,15 +210,10 @@ Public Class Range
     End Sub
 
     ''' <summary>
-    ''' Reads the top-left cell; a write fills every cell of the range (Nothing clears), a
-    ''' one-dimensional array its columns from the first element on, as Excel does.
+    ''' A write fills every cell of the range (Nothing clears), a one-dimensional array its columns
+    ''' from the first element on, as Excel does.
     ''' </summary>
-    Public Property Value As Object
-        Get
-            Dim v As Object = Nothing
-            mSheet.mValues.TryGetValue(Worksheet.Key(mRow1, mCol1), v)
-            Return v
-        End Get
+    Public WriteOnly Property Value As Object
         Set(v As Object)
             For r = mRow1 To mRow2
                 For c = mCol1 To mCol2
@@ -250,13 +224,8 @@ Public Class Range
         End Set
     End Property
 
-    ''' <summary>The style name (e.g. "Heading 3") of the top-left cell; a write sets it on every cell.</summary>
-    Public Property Style As Object
-        Get
-            Dim s As String = Nothing
-            If Not mSheet.mStyles.TryGetValue(Worksheet.Key(mRow1, mCol1), s) Then s = "Normal"
-            Return s
-        End Get
+    ''' <summary>The style name (e.g. "Heading 3"), set on every cell of the range.</summary>
+    Public WriteOnly Property Style As Object
         Set(v As Object)
             For r = mRow1 To mRow2
                 For c = mCol1 To mCol2
