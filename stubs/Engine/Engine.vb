@@ -1,5 +1,5 @@
 ' Stand-in for the native corrosion engine, the simulation library whose "*_F" entry points PointModel calls.
-' It keeps what the setters give it; runSimulation_F steps simulated time (minutes) to the duration at the output
+' It keeps the data its model uses; runSimulation_F steps simulated time (minutes) to the duration at the output
 ' interval, rates CO2 corrosion with the de Waard-Lotz-Dugstad (1995) correlation (reaction term with fugacity and
 ' pH correction, flow term with velocity and diameter), adds mass-transfer-limited H2S and HAc reduction
 ' (Berger-Hau), lets FeCO3 (de Waard-Milliams scale factor) and FeS films grow, and writes the output file that
@@ -35,13 +35,12 @@ Public Class Engine
         {"Ac-", 0.00000000109}, {"H2S", 0.00000000161}, {"HS-", 0.00000000173}, {"S2-", 0.00000000173}}
 
     Private Shared ReadOnly mLock As New Object
-    Private Shared mTraceLevel, mTraceUnit, mOutputMode, mCorrosionType, mSteelType, mNumSpecies, mNumReactions, mFlowType As Integer
+    Private Shared mTraceLevel As Integer
     Private Shared mTempC, mPressure, mPh, mDiameter, mPCO2, mPH2S, mPHAc, mDensity, mKinVisc, mVelocity, mLayer As Double
     Private Shared mDuration, mInterval As Double
-    Private Shared mRestart As Boolean
     Private Shared mGenOutput As Boolean = True
     Private Shared mOptions As String() = {}
-    Private Shared mCaseDir As String = "", mCaseName As String = "", mFileName As String = ""
+    Private Shared mCaseDir As String = "", mFileName As String = ""
     Private Shared mState As RunState
     Private Shared mPause, mStop As Boolean
     Private Shared mTime, mRate, mSurfacePh, mPrecFeCO3, mPrecFeS As Double
@@ -68,12 +67,12 @@ Public Class Engine
         mTraceLevel = level
     End Sub
 
+    ''' <summary>The stand-in traces to System.Diagnostics.Trace whatever unit is given.</summary>
     Public Shared Sub setTraceUnit_F(unit As Integer)
-        mTraceUnit = unit
     End Sub
 
+    ''' <summary>The stand-in writes one output format whatever mode is given.</summary>
     Public Shared Sub setOutputMode_F(mode As Integer)
-        mOutputMode = mode
     End Sub
 
     Public Shared Sub isGenOutputFile_F(flag As Integer)
@@ -83,7 +82,6 @@ Public Class Engine
     ''' <summary>Clears the case, composition, flow and simulation data and the last run; output settings stay.</summary>
     Public Shared Sub initData_F()
         SyncLock mLock
-            mCorrosionType = 0 : mSteelType = 0 : mNumSpecies = 0 : mNumReactions = 0 : mFlowType = 0
             mTempC = 0 : mPressure = 0 : mPh = 7 : mDiameter = 0 : mPCO2 = 0 : mPH2S = 0 : mPHAc = 0
             mDensity = 0 : mKinVisc = 0 : mVelocity = 0 : mLayer = 0 : mDuration = 0 : mInterval = 0
             mTime = 0 : mRate = 0 : mSurfacePh = 7 : mPrecFeCO3 = 0 : mPrecFeS = 0 : mPorFeCO3 = 1 : mPorFeS = 1
@@ -96,15 +94,14 @@ Public Class Engine
         mInterval = interval
     End Sub
 
-    ''' <summary>Temperature in C, total pressure in bar.</summary>
+    ''' <summary>Temperature in C, total pressure in bar; the stand-in rates every corrosion and steel type alike.</summary>
     Public Shared Sub setCorrosionCaseData_F(corrosionType As Integer, temperature As Double, totalPressure As Double, pH As Double, steelType As Integer)
-        mCorrosionType = corrosionType : mTempC = temperature : mPressure = totalPressure : mPh = pH : mSteelType = steelType
+        mTempC = temperature : mPressure = totalPressure : mPh = pH
     End Sub
 
-    ''' <summary>The native routine took the first element of each array; this stand-in keeps the sizes only.</summary>
+    ''' <summary>The native routine took the first element of each array; the stand-in works from pH and gas contents instead.</summary>
     Public Shared Sub setCompositionData_F(numSpecies As Integer, specIndex As Integer, concentration As Double, numReactions As Integer,
                                            charge As Integer, diffCoef As Double, stoich As Integer, rate As Double)
-        mNumSpecies = numSpecies : mNumReactions = numReactions
     End Sub
 
     ''' <summary>Diameter and water layer thickness in m, gas contents as partial pressures in bar, density kg/m3,
@@ -113,7 +110,7 @@ Public Class Engine
                                          waterDensity As Double, kinematicViscosity As Double, waterLayerVelocity As Double,
                                          waterLayerThickness As Double, flowType As Integer)
         mDiameter = diameter : mPCO2 = co2Content : mPH2S = h2sContent : mPHAc = hacContent : mDensity = waterDensity
-        mKinVisc = kinematicViscosity : mVelocity = waterLayerVelocity : mLayer = waterLayerThickness : mFlowType = flowType
+        mKinVisc = kinematicViscosity : mVelocity = waterLayerVelocity : mLayer = waterLayerThickness
     End Sub
 
     ''' <summary>The species to write, as one list (separated by "," ";" "|" or tabs).</summary>
@@ -125,16 +122,15 @@ Public Class Engine
     Public Shared Sub setCaseDirAndName_F(dirAndName As String, length As Integer)
         Dim s = Left(dirAndName, length), i = s.LastIndexOf(","c)
         mCaseDir = If(i < 0, s, s.Substring(0, i))
-        mCaseName = If(i < 0, "", s.Substring(i + 1))
     End Sub
 
     Public Shared Sub setOutputFileName_F(fileName As String, length As Integer)
         mFileName = Left(fileName, length)
     End Sub
 
-    ''' <summary>Duration in minutes; restart is kept (callers pass False).</summary>
+    ''' <summary>Duration in minutes; every run starts afresh (callers pass restart False).</summary>
     Public Shared Sub setSimulationData_F(duration As Double, restart As Boolean)
-        mDuration = duration : mRestart = restart
+        mDuration = duration
     End Sub
 #End Region
 
