@@ -35,6 +35,7 @@ Partial Class multicorpWindowShell
         Me.exitMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.simulationMenu = New System.Windows.Forms.ToolStripMenuItem()
         Me.runMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.addSectionMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.licenceMenu = New System.Windows.Forms.ToolStripMenuItem()
         Me.activationsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.deactivateMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -106,7 +107,7 @@ Partial Class multicorpWindowShell
         '
         'simulationMenu
         '
-        Me.simulationMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.runMenuItem})
+        Me.simulationMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.runMenuItem, Me.addSectionMenuItem})
         Me.simulationMenu.Name = "simulationMenu"
         Me.simulationMenu.Text = "&Simulation"
         '
@@ -115,6 +116,12 @@ Partial Class multicorpWindowShell
         Me.runMenuItem.Enabled = False
         Me.runMenuItem.Name = "runMenuItem"
         Me.runMenuItem.Text = "&Run"
+        '
+        'addSectionMenuItem
+        '
+        Me.addSectionMenuItem.Enabled = False
+        Me.addSectionMenuItem.Name = "addSectionMenuItem"
+        Me.addSectionMenuItem.Text = "&Add pipe section"
         '
         'licenceMenu
         '
@@ -236,6 +243,7 @@ Partial Class multicorpWindowShell
     Friend WithEvents exitMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents simulationMenu As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents runMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents addSectionMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents licenceMenu As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents activationsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents deactivateMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -62,7 +62,7 @@ Public Class multicorpWindowShell
     End Sub
 
     Private Sub enableCaseCommands(ByVal enabled As Boolean)
-        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, runMenuItem}
+        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, runMenuItem, addSectionMenuItem}
             item.Enabled = enabled
         Next
         statusLabel.Text = If(enabled, "Licence valid.", "The licence check has not passed: case commands stay disabled.")
@@ -234,6 +234,19 @@ Public Class multicorpWindowShell
                    End Sub)
     End Sub
 
+    ''' <summary>
+    ''' A section at the end of a line run's pipeline, shown in the pipeline's editor.
+    ''' </summary>
+    Private Sub addSectionMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles addSectionMenuItem.Click
+        runCommand(Sub()
+                       Dim line As AbstractModel = currentCase().getModel(NameList.MODEL_NAME_PIPELINE)
+                       If line Is Nothing OrElse Not line.IsVisible Then Throw New MulticorpException("Choose a line run first.")
+                       line.addSection()
+                       showParameters(line)
+                       showProcessTree()
+                   End Sub)
+    End Sub
+
     Public Sub onRetriveDataFromCorrSim() Implements SimulationDataListener.onRetriveDataFromCorrSim
         Dim model As CorrosionModel = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
         BeginInvoke(New MethodInvoker(Sub() statusLabel.Text = String.Format("Simulating: time {0:G4}, corrosion rate {1:G4}", model.getSimulationTime(), model.getCorrosionRate())))
@@ -340,7 +353,21 @@ Public Class multicorpWindowShell
         For Each p In params
             Dim editor As Control = Nothing
             Dim unit As String = ""
-            If Not p.IsVisible Then
+            If Not p.IsVisible AndAlso Not TypeOf p Is LinearRangeParameter Then
+            ElseIf TypeOf p Is LinearRangeParameter Then
+                ' A sweep as "min max points" in the base unit; an empty box drops it.
+                Dim lp = CType(p, LinearRangeParameter)
+                Dim box As New TextBox With {.Text = If(lp.IsVisible, String.Join(" ", lp.getValues().First(), lp.getValues().Last(), lp.getValues().Length), ""), .Width = 120}
+                AddHandler box.Leave, Sub() runCommand(Sub()
+                                                           If Not box.Modified Then Return
+                                                           Dim v = box.Text.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+                                                           lp.XMLInputNode = If(v.Length = 0, <VaryingParameter isVisible="false"/>, <VaryingParameter isVisible="true" minValue=<%= v(0) %> maxValue=<%= v(1) %> numOfPoints=<%= v(2) %>/>)
+                                                           lp.readParamInputAttributes()
+                                                           CType(mEditedModel, MultiPlexModel).onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
+                                                           If lp.IsVisible AndAlso Not lp.Vaild Then Throw New MulticorpException(lp.DisplayName & ": the range lies outside the parameter's limits.")
+                                                       End Sub)
+                editor = box
+                unit = lp.BaseParam.getBaseUnitName()
             ElseIf TypeOf p Is OptionParameter Then
                 Dim op = CType(p, OptionParameter)
                 Dim combo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 220}
@@ -373,7 +400,10 @@ Public Class multicorpWindowShell
                 paramEditor.Controls.Add(New Label With {.Text = unit, .AutoSize = True, .Anchor = AnchorStyles.Left})
             End If
         Next
-        For Each g In model.getParamGroups()
+        Dim groups As IEnumerable(Of ParamGroup) = model.getParamGroups()
+        ' The groups of a parametric run's range parameters (their visibility marks the chosen ones).
+        If TypeOf model Is MultiPlexModel Then groups = groups.Concat(CType(model, MultiPlexModel).getRequiredDoubleParametersInGroup())
+        For Each g In groups
             If g.IsVisible Then
                 Dim header As New Label With {.Text = g.DisplayName, .Font = New Font(Font, FontStyle.Bold), .AutoSize = True}
                 paramEditor.Controls.Add(header)
