@@ -5,6 +5,7 @@ Imports edu.obrelia.zalbemex
 Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.corrcase
 Imports edu.obrelia.zalbemex.multicorp.postprocessing
@@ -72,6 +73,28 @@ Public Class FileTests
             Assert.Equal(5.5, reopened.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(), 6)
             Assert.Equal("MulticorpModel", reopened.getModel(NameList.MODEL_TYPE_CORROSION_MODEL).GetType().Name)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AParametricCaseReopensWithItsSweepAndALineCaseReopens()
+        Dim cc = NewCase()
+        cc.selectSimulationType(2, False)
+        Dim batch As MultiPlexModel = cc.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        Dim t As LinearRangeParameter = batch.getParameter(NameList.TEMPERATURE & "(V)")
+        t.XMLInputNode = <VaryingParameter isVisible="true" minValue="40" maxValue="80" numOfPoints="3"/>
+        t.readParamInputAttributes()
+        batch.onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
+        cc.save(False, False)
+        Dim archive = dir & "Case1" & NameList.MULTICORP_ARCHIVE_FILE_EXT
+
+        Dim reopened As New CorrosionCase(archive, AggregateModel.CaseAction.OPEN)
+        Dim sweep = CType(reopened.getModel(NameList.MODEL_TYPE_CORROSION_MODEL), MultiPlexModel).getVaryingParameters().Single()
+        Assert.Same(reopened.getParameter(NameList.TEMPERATURE), sweep.BaseParam)
+        Assert.Equal({40.0, 60.0, 80.0}, sweep.getValues())
+        DataController.setCorrosionCase(reopened)
+        reopened.selectSimulationType(3, False)
+        reopened.save(False, False)
+        Assert.Equal("LineModel", New CorrosionCase(archive, AggregateModel.CaseAction.OPEN).getModel(NameList.MODEL_TYPE_CORROSION_MODEL).GetType().Name)
     End Sub
 
     <Fact>

@@ -401,10 +401,10 @@ Public Class multicorpWindowShell
             End If
         Next
         Dim groups As IEnumerable(Of ParamGroup) = model.getParamGroups()
-        ' The groups of a parametric run's range parameters (their visibility marks the chosen ones).
-        If TypeOf model Is MultiPlexModel Then groups = groups.Concat(CType(model, MultiPlexModel).getRequiredDoubleParametersInGroup())
+        ' A parametric or line run's groups hold its range parameters; all are shown (their visibility marks the chosen ones).
+        If TypeOf model Is MultiPlexModel Then groups = CType(model, MultiPlexModel).getRequiredDoubleParametersInGroup()
         For Each g In groups
-            If g.IsVisible Then
+            If g.IsVisible OrElse TypeOf model Is MultiPlexModel Then
                 Dim header As New Label With {.Text = g.DisplayName, .Font = New Font(Font, FontStyle.Bold), .AutoSize = True}
                 paramEditor.Controls.Add(header)
                 paramEditor.SetColumnSpan(header, 3)

@@ -64,6 +64,7 @@ Public Class LinearRangeParameter
         paramAttributes.Add(New XAttribute("minValue", mMinValue))
         paramAttributes.Add(New XAttribute("maxValue", mMaxValue))
         paramAttributes.Add(New XAttribute("numOfPoints", mNumOfPoints))
+        paramAttributes.Add(New XAttribute("isVisible", IsVisible))
     End Sub
 
     Public Overrides Sub writeInExcel(ByVal sheet As Excel.Worksheet, ByVal row As Integer, ByVal column As Integer)

@@ -507,15 +507,24 @@ Namespace basemodel
         End Sub
 
         ''' <summary>
-        ''' One group of the corrosion model per model of the case's conditions, holding a range
-        ''' parameter (hidden until chosen) for each numeric input.
+        ''' The range groups of a parametric or line run, one per model of the case's conditions and the pipe
+        ''' properties, each a range parameter (hidden until chosen) per numeric input. They are the model's own
+        ''' groups (saved with it); those it holds already (read from its case file) are kept, bound anew.
         ''' </summary>
-        Public Sub collectVaryingParameters(mDoubleParamGroupList As List(Of ParamGroup))
-            For Each m As AbstractModel In New AbstractModel() {Me, mCompositionModel, mFlowModel}
+        Public Sub collectVaryingParameters(ByVal model As AbstractModel, mDoubleParamGroupList As List(Of ParamGroup))
+            Dim old As Hashtable = model.getParamGroupTable().Clone()
+            model.getParamGroupTable().Clear()
+            For Each m As AbstractModel In New AbstractModel() {Me, mCompositionModel, mFlowModel, mPipelineModel?.getParamGroup("Pipe Properties")}
                 If m Is Nothing Then Continue For
-                Dim g As New ParamGroup(mCorrosionModel, m.DisplayName & "(V)")
+                Dim g As ParamGroup = If(old(m.DisplayName & "(V)"), New ParamGroup(model, m.DisplayName & "(V)"))
+                model.getParamGroupTable()(g.ModelName) = g
                 For Each p As AbstractParameter In m.getAllParameters()
-                    If TypeOf p Is Parameter AndAlso Not p.IsOutput Then g.addParameter(New LinearRangeParameter(g, CType(p, Parameter)) With {.IsVisible = False})
+                    If TypeOf p Is Parameter AndAlso Not p.IsOutput Then
+                        Dim r As LinearRangeParameter = If(g.getParameter(p.ParamName & "(V)"), New LinearRangeParameter(g, CType(p, Parameter)) With {.IsVisible = False})
+                        r.setParameter(p)
+                        r.ValidateRange()
+                        g.addParameter(r)
+                    End If
                 Next
                 mDoubleParamGroupList.Add(g)
             Next

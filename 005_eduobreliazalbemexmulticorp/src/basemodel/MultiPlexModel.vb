@@ -80,7 +80,9 @@ Namespace basemodel
         End Function
 
         Public Overridable Sub collectDoubleParameters()
-
+            mDoubleParamGroupList.Clear()
+            CType(getCorrosionCase(), AbstractCase).collectVaryingParameters(Me, mDoubleParamGroupList)
+            onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
         End Sub
 
         Public Sub unSelectParameters()
@@ -335,6 +337,8 @@ Namespace basemodel
 
         Public Overrides Sub readParamNode(ByVal xInputDoc As XDocument, ByVal nodeName As String)
             MyBase.readParamNode(xInputDoc, nodeName)
+            ' The range groups are built first, so the sweep saved in them is read next.
+            collectDoubleParameters()
         End Sub
 
 

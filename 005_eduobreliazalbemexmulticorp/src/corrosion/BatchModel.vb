@@ -18,11 +18,6 @@ Namespace corrosion
             mModelName = NameList.MODEL_NAME_BATCH_MODEL
         End Sub
 
-        Public Overrides Sub collectDoubleParameters()
-            mDoubleParamGroupList.Clear()
-            CType(getCorrosionCase(), AbstractCase).collectVaryingParameters(mDoubleParamGroupList)
-        End Sub
-
         ''' <summary>
         ''' A sweep needs at least one varying parameter.
         ''' </summary>
