@@ -7,6 +7,9 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.corrcase
 Imports edu.obrelia.zalbemex.multicorp.process
+Imports edu.obrelia.zalbemex.modeling.param
+Imports edu.obrelia.zalbemex.modeling.process
+Imports MulticorpEngine
 Imports Xunit
 
 ' The main window under Xvfb, not shown: the licence check (on Shown) does not run.
@@ -17,7 +20,7 @@ Public Class ShellTests
         AbstractModel.isLicenseValid = False
         Using w As New multicorpWindowShell()
             Dim items = w.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)())
-            For Each name In {"newCaseMenuItem", "openMenuItem", "saveMenuItem", "saveAsMenuItem", "exportMenuItem", "runMenuItem"}
+            For Each name In {"newCaseMenuItem", "openMenuItem", "saveMenuItem", "saveAsMenuItem", "exportMenuItem", "runMenuItem", "stopMenuItem", "activationsMenuItem", "deactivateMenuItem"}
                 Assert.False(items.Single(Function(i) i.Name = name).Enabled)
             Next
             Assert.Contains("licence", w.Controls.OfType(Of StatusStrip)().Single().Items(0).Text)
@@ -62,6 +65,116 @@ Public Class ShellTests
             addSection.Enabled = True ' as the licence check does once the window shows
             addSection.PerformClick()
             Assert.Equal(2, CType(DataController.getCorrosionCase().getModel(NameList.MODEL_NAME_PIPELINE), AbstractPipeline).getAllSections().Length)
+        End Using
+    End Sub
+
+    ''' <summary>A new case in the window with water flow, the first corrosion type and the run type chosen in the editor, the Simulation node selected.</summary>
+    Private Shared Function OpenSimulation(ByVal w As multicorpWindowShell, ByVal simuType As Integer) As CorrosionModel
+        MulticorpRunner.initialize()
+        w.setCase(New CorrosionCase("shell", Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & "\", AggregateModel.CaseAction.CREATE))
+        CType(Editor(w, NameList.FLOW_TYPE), ComboBox).SelectedIndex = 1
+        CType(Editor(w, NameList.CORROSION_TYPE), ComboBox).SelectedIndex = 1
+        CType(Editor(w, NameList.SIMU_TYPE), ComboBox).SelectedIndex = simuType
+        Dim tree = CType(Editor(w, "processTree"), TreeView)
+        Dim created = {w.Handle, tree.Handle} ' a tree with a handle raises AfterSelect; the window's handle lets runs report back
+        tree.SelectedNode = SimulationNode(w)
+        Return DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+    End Function
+
+    Private Shared Function Editor(ByVal w As Form, ByVal name As String) As Control
+        Return w.Controls.Find(name, True).Single()
+    End Function
+
+    Private Shared Function SimulationNode(ByVal w As Form) As SimulationProcNode
+        Return CType(Editor(w, "processTree"), TreeView).Nodes.OfType(Of SimulationProcNode)().Single()
+    End Function
+
+    ''' <summary>Text typed into an editor box; the box keeps the focus (no Leave).</summary>
+    Private Shared Sub Type(ByVal w As Form, ByVal name As String, ByVal text As String)
+        Dim box = CType(Editor(w, name), TextBox)
+        box.Text = text
+        box.Modified = True
+    End Sub
+
+    ''' <summary>Clicks a menu command, enabled as the passed licence check does.</summary>
+    Private Shared Sub Click(ByVal w As Form, ByVal name As String)
+        Dim item = w.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)()).Single(Function(i) i.Name = name)
+        item.Enabled = True
+        item.PerformClick()
+    End Sub
+
+    ''' <summary>Lets the window handle its messages until the condition holds.</summary>
+    Private Shared Function Until(ByVal condition As Func(Of Boolean)) As Boolean
+        Return Threading.SpinWait.SpinUntil(Function()
+                                                Application.DoEvents()
+                                                Return condition()
+                                            End Function, 30000)
+    End Function
+
+    <Fact>
+    Public Sub APendingEditReachesTheMenuCommandAndASweepRowActsOnItsOwnModel()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            Dim batch As MultiPlexModel = OpenSimulation(w, 2)
+            Type(w, NameList.TEMPERATURE & "(V)", "40 80 3")
+            Click(w, "saveMenuItem")
+            Assert.Equal({40.0, 60.0, 80.0}, batch.getVaryingParameters().Single().getValues())
+
+            Dim row = Editor(w, NameList.TEMPERATURE & "(V)")
+            Type(w, NameList.TEMPERATURE & "(V)", "20 40 3")
+            w.setCase(New CorrosionCase("other", Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & "\", AggregateModel.CaseAction.CREATE))
+            GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(row, {EventArgs.Empty})
+            Assert.Equal({20.0, 30.0, 40.0}, batch.getVaryingParameters().Single().getValues())
+            Assert.DoesNotContain("cast", w.Controls.OfType(Of StatusStrip)().Single().Items(0).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheEditorShowsTheOutputsOfAFinishedRun()
+        AbstractModel.isLicenseValid = True
+        Engine.StepDelay = 0
+        Using w As New multicorpWindowShell()
+            Dim model = OpenSimulation(w, 1)
+            Type(w, NameList.SIMU_DURATION, "3")
+            Click(w, "runMenuItem")
+            Assert.True(Until(Function() Editor(w, NameList.SIMU_TIME).Text = "3"))
+            Dim rate As Parameter = model.getParameter(NameList.CORROSION_RATE)
+            Assert.Equal(rate.getViewValue(rate.getCurrentUnit()), Editor(w, NameList.CORROSION_RATE).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnOutputOptionCheckedInTheEditorIsSelected()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            Dim model = OpenSimulation(w, 1)
+            Dim list = CType(Editor(w, NameList.OUTPUT_OPTIONS), CheckedListBox)
+            list.SetItemChecked(list.Items.IndexOf("Fe2+"), True)
+            Assert.Equal("Fe2+", model.getOutputOptions().getStringValue())
+            Assert.Equal(AbstractModel.ModelState.Success, CType(SimulationNode(w).Nodes(1), ProcessNode).getState())
+            list.SetItemChecked(list.Items.IndexOf("Fe2+"), False)
+            Assert.Equal("", model.getOutputOptions().getStringValue())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PauseContinueAndStopActOnTheRun()
+        AbstractModel.isLicenseValid = True
+        Engine.StepDelay = 20
+        Using w As New multicorpWindowShell()
+            Dim model = OpenSimulation(w, 1)
+            Dim state = Function() CType(model.SimulationState, CorrosionModel.SIMULATION_STATE)
+            Click(w, "runMenuItem")
+            Assert.True(Until(Function() Engine.State = Engine.RunState.Running))
+            Click(w, "pauseMenuItem")
+            Assert.Equal(Engine.RunState.Paused, Engine.State)
+            Assert.Equal(CorrosionModel.SIMULATION_STATE.Paused, state())
+            Click(w, "continueMenuItem")
+            Assert.Equal(CorrosionModel.SIMULATION_STATE.Running, state())
+            Click(w, "stopMenuItem")
+            Assert.True(Until(Function() Engine.State = Engine.RunState.Destroyed))
+            Assert.Equal(CorrosionModel.SIMULATION_STATE.Stopped, state())
+            Assert.Equal("0", Editor(w, NameList.CORROSION_RATE).Text)
         End Using
     End Sub
 

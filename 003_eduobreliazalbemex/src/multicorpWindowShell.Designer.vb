@@ -36,6 +36,9 @@ Partial Class multicorpWindowShell
         Me.simulationMenu = New System.Windows.Forms.ToolStripMenuItem()
         Me.runMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.addSectionMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.pauseMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.continueMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.stopMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.licenceMenu = New System.Windows.Forms.ToolStripMenuItem()
         Me.activationsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.deactivateMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -107,7 +110,7 @@ Partial Class multicorpWindowShell
         '
         'simulationMenu
         '
-        Me.simulationMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.runMenuItem, Me.addSectionMenuItem})
+        Me.simulationMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.runMenuItem, Me.pauseMenuItem, Me.continueMenuItem, Me.stopMenuItem, Me.addSectionMenuItem})
         Me.simulationMenu.Name = "simulationMenu"
         Me.simulationMenu.Text = "&Simulation"
         '
@@ -123,6 +126,24 @@ Partial Class multicorpWindowShell
         Me.addSectionMenuItem.Name = "addSectionMenuItem"
         Me.addSectionMenuItem.Text = "&Add pipe section"
         '
+        'pauseMenuItem
+        '
+        Me.pauseMenuItem.Enabled = False
+        Me.pauseMenuItem.Name = "pauseMenuItem"
+        Me.pauseMenuItem.Text = "&Pause"
+        '
+        'continueMenuItem
+        '
+        Me.continueMenuItem.Enabled = False
+        Me.continueMenuItem.Name = "continueMenuItem"
+        Me.continueMenuItem.Text = "&Continue"
+        '
+        'stopMenuItem
+        '
+        Me.stopMenuItem.Enabled = False
+        Me.stopMenuItem.Name = "stopMenuItem"
+        Me.stopMenuItem.Text = "S&top"
+        '
         'licenceMenu
         '
         Me.licenceMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.activationsMenuItem, Me.deactivateMenuItem})
@@ -131,11 +152,13 @@ Partial Class multicorpWindowShell
         '
         'activationsMenuItem
         '
+        Me.activationsMenuItem.Enabled = False
         Me.activationsMenuItem.Name = "activationsMenuItem"
         Me.activationsMenuItem.Text = "List &activations"
         '
         'deactivateMenuItem
         '
+        Me.deactivateMenuItem.Enabled = False
         Me.deactivateMenuItem.Name = "deactivateMenuItem"
         Me.deactivateMenuItem.Text = "&Deactivate this machine"
         '
@@ -244,6 +267,9 @@ Partial Class multicorpWindowShell
     Friend WithEvents simulationMenu As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents runMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents addSectionMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents pauseMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents continueMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents stopMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents licenceMenu As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents activationsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents deactivateMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -62,7 +62,7 @@ Public Class multicorpWindowShell
     End Sub
 
     Private Sub enableCaseCommands(ByVal enabled As Boolean)
-        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, runMenuItem, addSectionMenuItem}
+        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, runMenuItem, pauseMenuItem, continueMenuItem, stopMenuItem, addSectionMenuItem, activationsMenuItem, deactivateMenuItem}
             item.Enabled = enabled
         Next
         statusLabel.Text = If(enabled, "Licence valid.", "The licence check has not passed: case commands stay disabled.")
@@ -155,6 +155,15 @@ Public Class multicorpWindowShell
             statusLabel.Text = ex.Message
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A menu click takes no focus, so an edited box gets no Leave: its edit is applied first.
+    ''' </summary>
+    Private Sub menu_DropDownItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles fileMenu.DropDownItemClicked, simulationMenu.DropDownItemClicked, licenceMenu.DropDownItemClicked
+        For Each box In paramEditor.Controls.OfType(Of TextBox)().Where(Function(b) b.Modified).ToList()
+            CType(box.Tag, Action)()
+        Next
+    End Sub
 #End Region
 
 #Region "Case commands"
@@ -225,13 +234,30 @@ Public Class multicorpWindowShell
 #End Region
 
 #Region "Simulation"
+    Private Function corrosionModel() As CorrosionModel
+        Dim model As CorrosionModel = currentCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        If model Is Nothing Then Throw New MulticorpException("Choose a simulation type first.")
+        Return model
+    End Function
+
     Private Sub runMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles runMenuItem.Click
         runCommand(Sub()
-                       Dim model As CorrosionModel = currentCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
-                       If model Is Nothing Then Throw New MulticorpException("Choose a simulation type first.")
+                       Dim model = corrosionModel()
                        model.registerListener(Me)
                        model.starSimulation()
                    End Sub)
+    End Sub
+
+    Private Sub pauseMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles pauseMenuItem.Click
+        runCommand(Sub() corrosionModel().pauseSimulation())
+    End Sub
+
+    Private Sub continueMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles continueMenuItem.Click
+        runCommand(Sub() corrosionModel().continueSimulation())
+    End Sub
+
+    Private Sub stopMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles stopMenuItem.Click
+        runCommand(Sub() corrosionModel().stopSimulation())
     End Sub
 
     ''' <summary>
@@ -249,7 +275,11 @@ Public Class multicorpWindowShell
 
     Public Sub onRetriveDataFromCorrSim() Implements SimulationDataListener.onRetriveDataFromCorrSim
         Dim model As CorrosionModel = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
-        BeginInvoke(New MethodInvoker(Sub() statusLabel.Text = String.Format("Simulating: time {0:G4}, corrosion rate {1:G4}", model.getSimulationTime(), model.getCorrosionRate())))
+        BeginInvoke(New MethodInvoker(Sub()
+                                          statusLabel.Text = String.Format("Simulating: time {0:G4}, corrosion rate {1:G4}", model.getSimulationTime(), model.getCorrosionRate())
+                                          ' The last retrieval may come after the run has finished: the editor then shows its values.
+                                          If model.SimulationState = CorrosionModel.SIMULATION_STATE.Done Then showParameters(mEditedModel)
+                                      End Sub))
     End Sub
 
     Public Sub clearData() Implements SimulationDataListener.clearData
@@ -272,6 +302,7 @@ Public Class multicorpWindowShell
             If p.IsOutput AndAlso p.HasResult Then Trace.WriteLine(p.DisplayName & " = " & p.getStringValue(), TraceEventType.Information.ToString)
         Next
         showProcessTree()
+        showParameters(mEditedModel)
     End Sub
 #End Region
 
@@ -358,14 +389,15 @@ Public Class multicorpWindowShell
                 ' A sweep as "min max points" in the base unit; an empty box drops it.
                 Dim lp = CType(p, LinearRangeParameter)
                 Dim box As New TextBox With {.Text = If(lp.IsVisible, String.Join(" ", lp.getValues().First(), lp.getValues().Last(), lp.getValues().Length), ""), .Width = 120}
-                AddHandler box.Leave, Sub() runCommand(Sub()
-                                                           If Not box.Modified Then Return
-                                                           Dim v = box.Text.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
-                                                           lp.XMLInputNode = If(v.Length = 0, <VaryingParameter isVisible="false"/>, <VaryingParameter isVisible="true" minValue=<%= v(0) %> maxValue=<%= v(1) %> numOfPoints=<%= v(2) %>/>)
-                                                           lp.readParamInputAttributes()
-                                                           CType(mEditedModel, MultiPlexModel).onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
-                                                           If lp.IsVisible AndAlso Not lp.Vaild Then Throw New MulticorpException(lp.DisplayName & ": the range lies outside the parameter's limits.")
-                                                       End Sub)
+                Dim batch = CType(mEditedModel, MultiPlexModel) ' the row's own model, also when the editor shows another
+                box.Tag = New Action(Sub() runCommand(Sub()
+                                                          If Not box.Modified Then Return
+                                                          Dim v = box.Text.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+                                                          lp.XMLInputNode = If(v.Length = 0, <VaryingParameter isVisible="false"/>, <VaryingParameter isVisible="true" minValue=<%= v(0) %> maxValue=<%= v(1) %> numOfPoints=<%= v(2) %>/>)
+                                                          lp.readParamInputAttributes()
+                                                          batch.onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
+                                                          If lp.IsVisible AndAlso Not lp.Vaild Then Throw New MulticorpException(lp.DisplayName & ": the range lies outside the parameter's limits.")
+                                                      End Sub))
                 editor = box
                 unit = lp.BaseParam.getBaseUnitName()
             ElseIf TypeOf p Is OptionParameter Then
@@ -377,6 +409,19 @@ Public Class multicorpWindowShell
                                                                                If op.onOptionChanged(s, e) Then showProcessTree() Else combo.SelectedIndex = op.getOptionIndex()
                                                                            End Sub)
                 editor = combo
+            ElseIf p Is TryCast(model, CorrosionModel)?.getOutputOptions() Then
+                ' The output options as a checked list; checking selects an option, unchecking deselects it.
+                Dim cm = CType(model, CorrosionModel)
+                Dim list As New CheckedListBox With {.CheckOnClick = True, .Width = 220}
+                Dim selected = p.getStringValue().Split(","c)
+                For Each item In CType(p, ListParameter).getItems()
+                    list.Items.Add(item, selected.Contains(item))
+                Next
+                AddHandler list.ItemCheck, Sub(s, e) runCommand(Sub()
+                                                                   Dim item = CStr(list.Items(e.Index))
+                                                                   If e.NewValue = CheckState.Checked Then cm.selectOutputOption(item) Else cm.deselectOutputOption(item)
+                                                               End Sub)
+                editor = list
             ElseIf TypeOf p Is CheckBoxParameter Then
                 Dim cp = CType(p, CheckBoxParameter)
                 Dim check As New CheckBox With {.CheckState = cp.CheckStates, .AutoSize = True}
@@ -385,13 +430,14 @@ Public Class multicorpWindowShell
             ElseIf TypeOf p Is Parameter Then
                 Dim np = CType(p, Parameter)
                 Dim box As New TextBox With {.Text = np.getViewValue(np.getCurrentUnit()), .ReadOnly = np.IsOutput, .Width = 120}
-                AddHandler box.Leave, Sub() runCommand(Sub()
-                                                           If box.Modified Then np.setValue(Double.Parse(box.Text), np.getCurrentUnit())
-                                                           box.Text = np.getViewValue(np.getCurrentUnit())
-                                                       End Sub)
+                box.Tag = New Action(Sub() runCommand(Sub()
+                                                          If box.Modified Then np.setValue(Double.Parse(box.Text), np.getCurrentUnit())
+                                                          box.Text = np.getViewValue(np.getCurrentUnit())
+                                                      End Sub))
                 editor = box
                 unit = np.getCurrentUnitName()
             End If
+            If TypeOf editor Is TextBox Then AddHandler editor.Leave, Sub() CType(editor.Tag, Action)()
             If editor IsNot Nothing Then
                 editor.Name = p.ParamName
                 editor.Enabled = p.IsEnabled

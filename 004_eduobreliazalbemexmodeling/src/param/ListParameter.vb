@@ -23,6 +23,10 @@ Public Class ListParameter
         mItems = New List(Of String)(items)
     End Sub
 
+    Public Function getItems() As String()
+        Return mItems.ToArray()
+    End Function
+
     ''' <summary>
     ''' Throws for a name that is not in the list.
     ''' </summary>
