@@ -6,6 +6,7 @@ Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.corrcase
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
 Imports edu.obrelia.zalbemex.multicorp.process
 Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.modeling.process
@@ -176,6 +177,66 @@ Public Class ShellTests
             Assert.Equal(CorrosionModel.SIMULATION_STATE.Stopped, state())
             Assert.Equal("0", Editor(w, NameList.CORROSION_RATE).Text)
         End Using
+    End Sub
+
+    ''' <summary>Answers the next file dialog with this title as a user does: types the path and clicks Save.</summary>
+    Private Shared Sub AnswerFileDialog(ByVal title As String, ByVal file As String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = title)
+                                   If dialog Is Nothing Then Return
+                                   timer.Dispose()
+                                   dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                                   dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+                               End Sub
+        timer.Start()
+    End Sub
+
+    <Fact>
+    Public Sub ALineRunsFlotoolsReportIsWrittenWithItsLog()
+        AbstractModel.isLicenseValid = True
+        Engine.StepDelay = 0
+        NameList.FLOTOOLS_EXECUTABLE = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "flotools_multicorp.exe")
+        Using w As New multicorpWindowShell()
+            OpenSimulation(w, 3)
+            Click(w, "runMenuItem")
+            Dim result As LineModelResult = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_RESULT)
+            Assert.True(Until(Function() result.hasData()))
+            Dim report = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "line.mflo")
+            Directory.CreateDirectory(Path.GetDirectoryName(report))
+            AnswerFileDialog(NameList.FLOTOOLS_REPORT_CREATE_TITLE, report)
+            Click(w, "flotoolsMenuItem")
+            Dim blocks = File.ReadAllLines(report).Where(Function(l) {"METADATA", "NETWORK", "CATALOG", "PROFILES", "TIMEPROFILES"}.Contains(l))
+            Assert.Equal({"METADATA", "NETWORK", "CATALOG", "PROFILES", "TIMEPROFILES"}, blocks)
+            Assert.Contains("Number of timesteps", File.ReadAllText(Path.Combine(Path.GetDirectoryName(report), "flotoolsreport.log")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheCaseFileIsWrittenWhereTheUserChooses()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            OpenSimulation(w, 1)
+            Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".mccase")
+            AnswerFileDialog(NameList.CASE_CREATE_TITLE, file)
+            Click(w, "caseFileMenuItem")
+            Assert.True(Until(Function() IO.File.Exists(file)))
+            Assert.Contains(NameList.OUTPUT_OPTIONS, IO.File.ReadAllText(file))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASettingChangedInTheEditorIsSavedAndReadOnTheNextStart()
+        AbstractModel.isLicenseValid = True
+        DataController.USER_SETTINGS_PATH = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
+        Using w As New multicorpWindowShell()
+            OpenSimulation(w, 1)
+            Click(w, "settingsMenuItem")
+            Type(w, NameList.CURVE_UPDATE_INTERVAL, "5")
+            Click(w, "saveSettingsMenuItem")
+        End Using
+        MulticorpRunner.initialize()
+        Assert.Equal(5.0, CDbl(DataController.getSettingValueByName(NameList.CURVE_UPDATE_INTERVAL)))
     End Sub
 
 End Class

@@ -31,6 +31,10 @@ Partial Class multicorpWindowShell
         Me.saveMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.saveAsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.exportMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.flotoolsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.caseFileMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.settingsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.saveSettingsMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.fileSeparator = New System.Windows.Forms.ToolStripSeparator()
         Me.exitMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.simulationMenu = New System.Windows.Forms.ToolStripMenuItem()
@@ -69,7 +73,7 @@ Partial Class multicorpWindowShell
         '
         'fileMenu
         '
-        Me.fileMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.newCaseMenuItem, Me.openMenuItem, Me.saveMenuItem, Me.saveAsMenuItem, Me.exportMenuItem, Me.fileSeparator, Me.exitMenuItem})
+        Me.fileMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.newCaseMenuItem, Me.openMenuItem, Me.saveMenuItem, Me.saveAsMenuItem, Me.exportMenuItem, Me.flotoolsMenuItem, Me.caseFileMenuItem, Me.settingsMenuItem, Me.saveSettingsMenuItem, Me.fileSeparator, Me.exitMenuItem})
         Me.fileMenu.Name = "fileMenu"
         Me.fileMenu.Text = "&File"
         '
@@ -102,6 +106,30 @@ Partial Class multicorpWindowShell
         Me.exportMenuItem.Enabled = False
         Me.exportMenuItem.Name = "exportMenuItem"
         Me.exportMenuItem.Text = "&Export to Excel"
+        '
+        'flotoolsMenuItem
+        '
+        Me.flotoolsMenuItem.Enabled = False
+        Me.flotoolsMenuItem.Name = "flotoolsMenuItem"
+        Me.flotoolsMenuItem.Text = "&Flotools report..."
+        '
+        'caseFileMenuItem
+        '
+        Me.caseFileMenuItem.Enabled = False
+        Me.caseFileMenuItem.Name = "caseFileMenuItem"
+        Me.caseFileMenuItem.Text = "&Case file..."
+        '
+        'settingsMenuItem
+        '
+        Me.settingsMenuItem.Enabled = False
+        Me.settingsMenuItem.Name = "settingsMenuItem"
+        Me.settingsMenuItem.Text = "Se&ttings"
+        '
+        'saveSettingsMenuItem
+        '
+        Me.saveSettingsMenuItem.Enabled = False
+        Me.saveSettingsMenuItem.Name = "saveSettingsMenuItem"
+        Me.saveSettingsMenuItem.Text = "Save settin&gs"
         '
         'exitMenuItem
         '
@@ -262,6 +290,10 @@ Partial Class multicorpWindowShell
     Friend WithEvents saveMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents saveAsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents exportMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents flotoolsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents caseFileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents settingsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents saveSettingsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents fileSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents exitMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents simulationMenu As System.Windows.Forms.ToolStripMenuItem

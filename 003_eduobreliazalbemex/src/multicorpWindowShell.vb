@@ -62,7 +62,7 @@ Public Class multicorpWindowShell
     End Sub
 
     Private Sub enableCaseCommands(ByVal enabled As Boolean)
-        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, runMenuItem, pauseMenuItem, continueMenuItem, stopMenuItem, addSectionMenuItem, activationsMenuItem, deactivateMenuItem}
+        For Each item In {newCaseMenuItem, openMenuItem, saveMenuItem, saveAsMenuItem, exportMenuItem, flotoolsMenuItem, caseFileMenuItem, settingsMenuItem, saveSettingsMenuItem, runMenuItem, pauseMenuItem, continueMenuItem, stopMenuItem, addSectionMenuItem, activationsMenuItem, deactivateMenuItem}
             item.Enabled = enabled
         Next
         statusLabel.Text = If(enabled, "Licence valid.", "The licence check has not passed: case commands stay disabled.")
@@ -226,6 +226,30 @@ Public Class multicorpWindowShell
                        cc.fileManager.ExcelBook.SaveAs(file)
                        Trace.WriteLine("Exported to " & file, TraceEventType.Information.ToString)
                    End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The Flotools report of the current case's result; only a line run's result writes one.
+    ''' </summary>
+    Private Sub flotoolsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles flotoolsMenuItem.Click
+        Using dialog As New SaveFileDialog With {.Title = NameList.FLOTOOLS_REPORT_CREATE_TITLE, .Filter = NameList.FILTER_FLOTOOLS}
+            If dialog.ShowDialog(Me) = DialogResult.OK Then runCommand(Sub() CType(currentCase().getModel(NameList.MODEL_TYPE_CORROSION_RESULT), CorrosionResult).generateFlotoolsReport(dialog.FileName))
+        End Using
+    End Sub
+
+    Private Sub caseFileMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles caseFileMenuItem.Click
+        runCommand(Sub() currentCase().generateCaseFile())
+    End Sub
+
+    ''' <summary>
+    ''' The user settings in the editor, as any model; Save settings writes them to the user's settings file.
+    ''' </summary>
+    Private Sub settingsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles settingsMenuItem.Click
+        runCommand(Sub() showParameters(DataController.getAllSettings()))
+    End Sub
+
+    Private Sub saveSettingsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles saveSettingsMenuItem.Click
+        runCommand(Sub() DataController.getAllSettings().saveSettings())
     End Sub
 
     Private Sub exitMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles exitMenuItem.Click

@@ -3,6 +3,7 @@ Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.linetopography
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
 
 Namespace corrosion
     ''' <summary>
@@ -55,10 +56,18 @@ Namespace corrosion
             line.resetPipeLine()
             getParameter(NameList.SIMU_COUNT_TOTAL).setValue(line.getTotalPointCount(), True, True)
             Dim section As PipeSection = line.getSection(0)
+            ' Each point's own result, in line order, for the line result's Flotools report.
+            Dim result As LineModelResult = cc.getModel(NameList.MODEL_TYPE_CORROSION_RESULT)
+            result.clearPointResult()
             Do
                 cc.setCurrentSection(section)
                 cc.updateSection()
                 Dim rate As Double = runPointModel()
+                Dim pointResult As New SinglePointModelResult()
+                pointResult.setCorrosionCase(cc)
+                cc.setModel(NameList.MODEL_TYPE_CORROSION_RESULT, result)
+                pointResult.loadSelectData(cc.fileManager.mtempFolderPath & cc.fileManager.currentOutputFilename & "." & getParameter(NameList.SIMU_COUNT_CURRENT).getIntegerValue)
+                result.addPointResult(pointResult)
                 Dim condensation As AbstractModel = cc.getModel(NameList.MODEL_NAME_CONDENSATION)
                 Yield joinRow(section.DisplayName, section.currentPoint, line.getCurrentLength(), rate,
                               mCurSinglePModel.collectCompositionModel().getParameter(NameList.PH).getDoubleValue,

@@ -232,9 +232,8 @@ Namespace postprocessing
     ''' </summary>
     Public Overrides Sub generateFlotoolsReport(ByVal path As String)
         Dim fptools As IO.StreamWriter = New IO.StreamWriter(path)
-        ' The diagnostic log goes in the report's folder. If the path has no "\", the log goes to
-        ' the current directory.
-        Dim flotools As IO.StreamWriter = New IO.StreamWriter(path.Substring(0, path.LastIndexOf("\") + 1) + "flotoolsreport.log")
+        ' The diagnostic log goes in the report's folder.
+        Dim flotools As IO.StreamWriter = New IO.StreamWriter(IO.Path.Combine(IO.Path.GetDirectoryName(path), "flotoolsreport.log"))
 
         fptools.WriteLine("MULTICORP " + System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString())
         fptools.WriteLine("METADATA")
@@ -309,7 +308,8 @@ Namespace postprocessing
         allParams.AddRange(pointResults(0).getCorrosionCase.getAllParameters())
         allParams.AddRange(pointResults(0).getCorrosionCase.getModel(edu.obrelia.zalbemex.modeling.globalresources.NameList.MODEL_NAME_COMPOSITION).getAllParameters())
         allParams.AddRange(pointResults(0).getCorrosionCase.getModel(edu.obrelia.zalbemex.modeling.globalresources.NameList.MODEL_NAME_FLOW_MODEL).getAllParameters())
-        allParams.AddRange(pointResults(0).getCorrosionCase.getModel(edu.obrelia.zalbemex.modeling.globalresources.NameList.MODEL_NAME_CONDENSATION).getAllParameters())
+        ' A case without top-of-line corrosion has no condensation model.
+        If pointResults(0).getCorrosionCase.getModel(edu.obrelia.zalbemex.modeling.globalresources.NameList.MODEL_NAME_CONDENSATION) IsNot Nothing Then allParams.AddRange(pointResults(0).getCorrosionCase.getModel(edu.obrelia.zalbemex.modeling.globalresources.NameList.MODEL_NAME_CONDENSATION).getAllParameters())
 
         ' Only visible parameters flagged for the report appear as profiles. The same filter is
         ' applied again when their values are written below.
