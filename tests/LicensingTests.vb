@@ -5,7 +5,9 @@ Imports System.Net.Sockets
 Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.Json
+Imports System.Windows.Forms
 Imports edu.obrelia.zalbemex.license.licensing
+Imports edu.obrelia.zalbemex.license.ui
 Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.multicorp.corrcase
 Imports Xunit
@@ -101,13 +103,49 @@ Public Class LicenseManagerTests
         Assert.True(Saw("POST /api/v1/mc5/activations") AndAlso Saw("POST /api/v1/mc5/deactivate-by-token"))
     End Sub
 
-    ' Returns fixed user data, answers "No" to every question and records what it is told.
+    <Fact>
+    Public Sub RegisterClickedAgainAfterARefusalActivatesAgain()
+        Dim failures = 0
+        ui.Registration = Function(callback)
+                              Using form As New RegisterForm(callback)
+                                  Dim find = Function(name As String) form.Controls.Find(name, True).Single()
+                                  form.Show()
+                                  find("nameTextBox").Text = "Ann"
+                                  find("emailTextBox").Text = "ann@example.org"
+                                  find("orgnizationTextBox").Text = "Lab"
+                                  CType(find("agreementCheckBox"), CheckBox).Checked = True
+                                  ' The form's own failure box is modal: a timer on this thread closes it and counts it.
+                                  Using closer As New Timer With {.Interval = 100, .Enabled = True}
+                                      AddHandler closer.Tick, Sub()
+                                                                  For Each box In Application.OpenForms.OfType(Of Form)().Where(Function(f) f IsNot form).ToList()
+                                                                      box.Close()
+                                                                      failures += 1
+                                                                  Next
+                                                              End Sub
+                                      For clicks = 1 To 2
+                                          CType(find("registerButton"), Button).PerformClick()
+                                          Assert.True(Threading.SpinWait.SpinUntil(Function()
+                                                                                        Application.DoEvents()
+                                                                                        Return failures = clicks AndAlso find("registerButton").Enabled
+                                                                                    End Function, 20000))
+                                      Next
+                                  End Using
+                              End Using
+                              Return False
+                          End Function
+        Assert.False(New HomeGrownLicenseManager("", statePath, ui, "Multicorp").checkAuthorization())
+        Assert.True(Threading.SpinWait.SpinUntil(Function() requests.Where(Function(r) r = "POST /api/v1/mc5/activate").Count() = 2, 10000))
+        Assert.Equal(2, ui.Messages.Where(Function(m) m.StartsWith("License not valid.")).Count())
+    End Sub
+
+    ' Returns fixed user data (or hands the registration to a test), answers "No" to every question and records what it is told.
     Private Class FixedUI
         Implements ILicensingUI
         Public User As User
+        Public Registration As Func(Of Func(Of User, Boolean), Boolean) = Function(callback) callback(User)
         Public ReadOnly Messages As New List(Of String)
         Public Function getRegistrationInfo(validationCallback As Func(Of User, Boolean)) As Boolean Implements ILicensingUI.getRegistrationInfo
-            Return validationCallback(User)
+            Return Registration(validationCallback)
         End Function
         Public Function showMessageForInvalidSession(validityMsg As String, options As MessageOptions) As String Implements ILicensingUI.showMessageForInvalidSession
             Messages.Add(validityMsg)

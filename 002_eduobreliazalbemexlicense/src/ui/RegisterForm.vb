@@ -46,7 +46,8 @@ Public Class RegisterForm
     Private Sub bw_DoWork(sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
 
         ' DoWork runs off the UI thread, so control changes are marshalled through Invoke.
-        ProgressBar1.Invoke(Sub() ProgressBar1.Visible = True)
+        ' The form's: Mono runs a control's Invoke on the calling thread while it has no handle.
+        Me.Invoke(Sub() ProgressBar1.Visible = True)
         _bw.ReportProgress(30)
         ' Inputs stay disabled during activation and after success; only the failure branch
         ' re-enables them.
@@ -75,14 +76,12 @@ Public Class RegisterForm
     Private Function CheckForInternetConnection() As Boolean
         Try
             Using client = New Net.WebClient()
-                ' The stream is opened only to prove the server answers; an HTTP error answer counts
-                ' as an answer, any other exception as no connection.
+                ' The stream is opened only to prove the server answers; any exception, whatever
+                ' its cause, counts as no connection.
                 Using stream As IO.Stream = client.OpenRead(My.Settings.LicenseServerUrl)
                     Return True
                 End Using
             End Using
-        Catch ex As Net.WebException When ex.Response IsNot Nothing
-            Return True
         Catch
             Return False
         End Try
