@@ -8,6 +8,7 @@ Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.corrcase
 Imports edu.obrelia.zalbemex.multicorp.postprocessing
 Imports edu.obrelia.zalbemex.multicorp.process
+Imports edu.obrelia.zalbemex.util.plot
 Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.modeling.process
 Imports MulticorpEngine
@@ -195,13 +196,10 @@ Public Class ShellTests
     <Fact>
     Public Sub ALineRunsFlotoolsReportIsWrittenWithItsLog()
         AbstractModel.isLicenseValid = True
-        Engine.StepDelay = 0
         NameList.FLOTOOLS_EXECUTABLE = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "flotools_multicorp.exe")
         Using w As New multicorpWindowShell()
             OpenSimulation(w, 3)
-            Click(w, "runMenuItem")
-            Dim result As LineModelResult = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_RESULT)
-            Assert.True(Until(Function() result.hasData()))
+            RunToResults(w)
             Dim report = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "line.mflo")
             Directory.CreateDirectory(Path.GetDirectoryName(report))
             AnswerFileDialog(NameList.FLOTOOLS_REPORT_CREATE_TITLE, report)
@@ -237,6 +235,68 @@ Public Class ShellTests
         End Using
         MulticorpRunner.initialize()
         Assert.Equal(5.0, CDbl(DataController.getSettingValueByName(NameList.CURVE_UPDATE_INTERVAL)))
+    End Sub
+
+    ''' <summary>Runs the case from the menu and selects the Results node once the output is loaded.</summary>
+    Private Shared Function RunToResults(ByVal w As Form) As CorrosionResult
+        Engine.StepDelay = 0
+        Click(w, "runMenuItem")
+        Dim result As CorrosionResult = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_RESULT)
+        Assert.True(Until(Function() result.hasData()))
+        CType(Editor(w, "processTree"), TreeView).SelectedNode = ResultsNode(w)
+        Return result
+    End Function
+
+    Private Shared Function ResultsNode(ByVal w As Form) As PostProcNode
+        Return CType(Editor(w, "processTree"), TreeView).Nodes.OfType(Of PostProcNode)().Single()
+    End Function
+
+    Private Shared Function Plot(ByVal w As Form) As ScatterPlot
+        Return CType(Editor(w, "plotArea"), PlotArea).Plot
+    End Function
+
+    ''' <summary>The plot area holds the data set's points, and Select Data and Display are done.</summary>
+    Private Shared Sub AssertDrawn(ByVal w As Form, ByVal expected As Series)
+        Assert.Equal(expected.getXValues(), Plot(w).getSeries()(0).getXValues())
+        Assert.Equal(expected.getYValues(), Plot(w).getSeries()(0).getYValues())
+        Assert.All({1, 2}, Sub(i) Assert.Equal(CInt(AbstractModel.ModelState.COMPLETE), CType(ResultsNode(w).Nodes(i), ProcessNode).getState()))
+    End Sub
+
+    <Fact>
+    Public Sub APointRunsCurveAndItsChosenResultAreDrawn()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            Dim model = OpenSimulation(w, 1)
+            Dim result As SinglePointModelResult = RunToResults(w)
+            Assert.True(Until(Function() Plot(w) Is model.getScatterPlot()))
+            CType(Editor(w, "Analysis Type"), ComboBox).SelectedIndex = CorrosionResult.ANALYSIS_TYPE.History
+            CType(Editor(w, "Data"), ComboBox).SelectedItem = NameList.CORROSION_RATE
+            AssertDrawn(w, result.getDataset(NameList.CORROSION_RATE, 0, CorrosionResult.ANALYSIS_TYPE.History))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AParametricRunsRateOverTheSweptTemperatureIsDrawn()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            OpenSimulation(w, 2)
+            Type(w, NameList.TEMPERATURE & "(V)", "40 80 3")
+            Dim result As MultiplexModelResult = RunToResults(w)
+            CType(Editor(w, "Primary"), ComboBox).SelectedItem = NameList.TEMPERATURE
+            AssertDrawn(w, result.getDataSet({NameList.TEMPERATURE, ""})(0))
+            Assert.Equal({40.0, 60.0, 80.0}, Plot(w).getSeries()(0).getXValues())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ALineRunsRateAlongThePipelineIsDrawn()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            OpenSimulation(w, 3)
+            Dim result As LineModelResult = RunToResults(w)
+            CType(Editor(w, "Along the pipeline"), ComboBox).SelectedItem = NameList.CORROSION_RATE
+            AssertDrawn(w, result.getSeries(NameList.SECTION_LENGTH, NameList.CORROSION_RATE))
+        End Using
     End Sub
 
 End Class

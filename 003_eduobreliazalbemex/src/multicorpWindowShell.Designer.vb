@@ -52,7 +52,9 @@ Partial Class multicorpWindowShell
         Me.splitTop = New System.Windows.Forms.SplitContainer()
         Me.processTree = New System.Windows.Forms.TreeView()
         Me.stateImages = New System.Windows.Forms.ImageList(Me.components)
+        Me.splitEditor = New System.Windows.Forms.SplitContainer()
         Me.paramEditor = New System.Windows.Forms.TableLayoutPanel()
+        Me.plotArea = New PlotArea()
         Me.traceBox = New System.Windows.Forms.TextBox()
         Me.menuStrip.SuspendLayout()
         Me.statusStrip.SuspendLayout()
@@ -62,6 +64,9 @@ Partial Class multicorpWindowShell
         Me.splitTop.Panel1.SuspendLayout()
         Me.splitTop.Panel2.SuspendLayout()
         Me.splitTop.SuspendLayout()
+        Me.splitEditor.Panel1.SuspendLayout()
+        Me.splitEditor.Panel2.SuspendLayout()
+        Me.splitEditor.SuspendLayout()
         Me.SuspendLayout()
         '
         'menuStrip
@@ -219,10 +224,24 @@ Partial Class multicorpWindowShell
         Me.splitTop.Location = New System.Drawing.Point(0, 0)
         Me.splitTop.Name = "splitTop"
         Me.splitTop.Panel1.Controls.Add(Me.processTree)
-        Me.splitTop.Panel2.AutoScroll = True
-        Me.splitTop.Panel2.Controls.Add(Me.paramEditor)
+        Me.splitTop.Panel2.Controls.Add(Me.splitEditor)
         Me.splitTop.Size = New System.Drawing.Size(1000, 460)
         Me.splitTop.SplitterDistance = 300
+        '
+        'splitEditor
+        '
+        Me.splitEditor.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.splitEditor.Name = "splitEditor"
+        Me.splitEditor.Panel1.AutoScroll = True
+        Me.splitEditor.Panel1.Controls.Add(Me.paramEditor)
+        Me.splitEditor.Panel2.Controls.Add(Me.plotArea)
+        Me.splitEditor.Size = New System.Drawing.Size(696, 460)
+        Me.splitEditor.SplitterDistance = 340
+        '
+        'plotArea
+        '
+        Me.plotArea.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.plotArea.Name = "plotArea"
         '
         'processTree
         '
@@ -279,6 +298,10 @@ Partial Class multicorpWindowShell
         Me.splitTop.Panel1.ResumeLayout(False)
         Me.splitTop.Panel2.ResumeLayout(False)
         Me.splitTop.ResumeLayout(False)
+        Me.splitEditor.Panel1.ResumeLayout(False)
+        Me.splitEditor.Panel1.PerformLayout()
+        Me.splitEditor.Panel2.ResumeLayout(False)
+        Me.splitEditor.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -311,6 +334,8 @@ Partial Class multicorpWindowShell
     Friend WithEvents splitTop As System.Windows.Forms.SplitContainer
     Friend WithEvents processTree As System.Windows.Forms.TreeView
     Friend WithEvents stateImages As System.Windows.Forms.ImageList
+    Friend WithEvents splitEditor As System.Windows.Forms.SplitContainer
     Friend WithEvents paramEditor As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents plotArea As PlotArea
     Friend WithEvents traceBox As System.Windows.Forms.TextBox
 End Class

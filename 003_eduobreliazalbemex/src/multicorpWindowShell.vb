@@ -301,6 +301,9 @@ Public Class multicorpWindowShell
         Dim model As CorrosionModel = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
         BeginInvoke(New MethodInvoker(Sub()
                                           statusLabel.Text = String.Format("Simulating: time {0:G4}, corrosion rate {1:G4}", model.getSimulationTime(), model.getCorrosionRate())
+                                          ' A point run's curve, redrawn as often as the model reports (every Curve Refresh Interval retrievals, and at the end).
+                                          Dim plot = model.getScatterPlot()
+                                          If plot IsNot Nothing Then plotArea.Plot = plot
                                           ' The last retrieval may come after the run has finished: the editor then shows its values.
                                           If model.SimulationState = CorrosionModel.SIMULATION_STATE.Done Then showParameters(mEditedModel)
                                       End Sub))
@@ -394,7 +397,60 @@ Public Class multicorpWindowShell
             c.Dispose()
         Next
         addParameters(model)
+        If TypeOf model Is CorrosionResult Then addResultChoices(CType(model, CorrosionResult))
         paramEditor.ResumeLayout()
+    End Sub
+
+    ''' <summary>
+    ''' What a loaded result can show, each choice drawn in the plot area: a point run's analysis type
+    ''' and curve, a parametric run's primary (and secondary) swept parameter, a line run's value along
+    ''' the pipeline.
+    ''' </summary>
+    Private Sub addResultChoices(ByVal result As CorrosionResult)
+        If TypeOf result Is LineModelResult Then
+            Dim y = addChoice("Along the pipeline", {NameList.CORROSION_RATE, NameList.PH, NameList.TEMPERATURE, NameList.TOTAL_PRESSURE, NameList.CONDENSATION_RATE})
+            AddHandler y.SelectedIndexChanged, Sub() runCommand(Sub() showResultPlot(result, {CType(result, LineModelResult).getSeries(NameList.SECTION_LENGTH, y.Text)}, NameList.SECTION_LENGTH, y.Text))
+        ElseIf TypeOf result Is MultiplexModelResult Then
+            Dim batch = CType(result, MultiplexModelResult)
+            Dim primary = addChoice("Primary", batch.getDataNames())
+            ' A second swept parameter gives one curve per value.
+            Dim secondary = If(batch.getDataNames().Length > 1, addChoice("Secondary", {""}.Concat(batch.getDataNames()).ToArray()), New ComboBox())
+            Dim draw = Sub() runCommand(Sub()
+                                            If primary.SelectedIndex >= 0 Then showResultPlot(result, batch.getDataSet({primary.Text, secondary.Text}), primary.Text, NameList.CORROSION_RATE)
+                                        End Sub)
+            AddHandler primary.SelectedIndexChanged, draw
+            AddHandler secondary.SelectedIndexChanged, draw
+        ElseIf TypeOf result Is SinglePointModelResult Then
+            Dim type = addChoice("Analysis Type", [Enum].GetNames(GetType(CorrosionResult.ANALYSIS_TYPE)))
+            type.SelectedIndex = result.CurrentAnalysisType
+            AddHandler type.SelectedIndexChanged, Sub() runCommand(Sub() result.selectAnalysisType(CType(type.SelectedIndex, CorrosionResult.ANALYSIS_TYPE)))
+            Dim data = addChoice("Data", {NameList.CORROSION_RATE, NameList.PH_FROM_SIMULATION, NameList.POROSITY, NameList.CORROSION_ALLOWANCE, NameList.OVERALL_CORROSION_RATE})
+            AddHandler data.SelectedIndexChanged, Sub() runCommand(Sub() showResultPlot(result, {CType(result, SinglePointModelResult).getDataset(data.Text, 0, result.CurrentAnalysisType)},
+                                                                                       If(result.CurrentAnalysisType = CorrosionResult.ANALYSIS_TYPE.Profile, NameList.DISTANCE, NameList.TIME), data.Text))
+        End If
+    End Sub
+
+    Private Function addChoice(ByVal name As String, ByVal items As String()) As ComboBox
+        Dim combo As New ComboBox With {.Name = name, .DropDownStyle = ComboBoxStyle.DropDownList, .Width = 220}
+        combo.Items.AddRange(items)
+        paramEditor.Controls.Add(New Label With {.Text = name, .AutoSize = True, .Anchor = AnchorStyles.Left})
+        paramEditor.Controls.Add(combo)
+        paramEditor.Controls.Add(New Label())
+        Return combo
+    End Function
+
+    ''' <summary>
+    ''' Choosing the data marks it selected, drawing it marks the graph displayed; the Results node's
+    ''' steps follow.
+    ''' </summary>
+    Private Sub showResultPlot(ByVal result As CorrosionResult, ByVal series As Util.Plot.Series(), ByVal xName As String, ByVal yName As String)
+        result.IsDataSelected = True
+        series = series.Where(Function(d) d IsNot Nothing).ToArray()
+        Dim plot As New Util.Plot.ScatterPlot(series, xName, yName, RectangleF.Empty)
+        plot.createSeriesColors()
+        plotArea.Plot = plot
+        result.IsGraphDisplayed = series.Length > 0
+        processTree.Nodes.OfType(Of PostProcNode)().Single().identifyNodeState()
     End Sub
 
     ''' <summary>

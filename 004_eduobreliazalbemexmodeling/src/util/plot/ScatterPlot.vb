@@ -14,6 +14,17 @@ Namespace Global.edu.obrelia.zalbemex.util.plot
             mBox = box
         End Sub
 
+        Public Function getSeries() As Series()
+            Return mSeries
+        End Function
+
+        ''' <summary>
+        ''' The x range from Left to Right, the y range from Top to Bottom.
+        ''' </summary>
+        Public Function getBoundingBox() As RectangleF
+            Return mBox
+        End Function
+
         Public Sub setBoundingBox(ByVal box As RectangleF)
             mBox = box
         End Sub
