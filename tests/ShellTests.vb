@@ -44,28 +44,16 @@ Public Class ShellTests
     <Fact>
     Public Sub ASweepAndASectionEnteredInTheWindowReachTheParametricAndLineRuns()
         AbstractModel.isLicenseValid = True
-        MulticorpRunner.initialize()
         Using w As New multicorpWindowShell()
-            w.setCase(New CorrosionCase("sweep", Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & "\", AggregateModel.CaseAction.CREATE))
-            Dim editor = Function(name As String) w.Controls.Find(name, True).Single()
-            CType(editor(NameList.FLOW_TYPE), ComboBox).SelectedIndex = 1
-            CType(editor(NameList.CORROSION_TYPE), ComboBox).SelectedIndex = 1
-            CType(editor(NameList.SIMU_TYPE), ComboBox).SelectedIndex = 2
-            Dim tree = CType(editor("processTree"), TreeView)
-            Dim handle = tree.Handle ' a tree with a handle raises AfterSelect
-            tree.SelectedNode = tree.Nodes.OfType(Of SimulationProcNode)().Single()
-            Dim box = CType(editor(NameList.TEMPERATURE & "(V)"), TextBox)
-            box.Text = "40 80 3"
-            box.Modified = True
-            GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {EventArgs.Empty})
-            Dim batch As MultiPlexModel = DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+            Dim batch As MultiPlexModel = OpenSimulation(w, 2)
+            Type(w, NameList.TEMPERATURE & "(V)", "40 80 3")
+            GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Editor(w, NameList.TEMPERATURE & "(V)"), {EventArgs.Empty})
             Assert.Equal({40.0, 60.0, 80.0}, batch.getVaryingParameters().Single().getValues())
 
+            Dim tree = CType(Editor(w, "processTree"), TreeView)
             tree.SelectedNode = tree.Nodes(0)
-            CType(editor(NameList.SIMU_TYPE), ComboBox).SelectedIndex = 3
-            Dim addSection = w.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)()).Single(Function(i) i.Name = "addSectionMenuItem")
-            addSection.Enabled = True ' as the licence check does once the window shows
-            addSection.PerformClick()
+            CType(Editor(w, NameList.SIMU_TYPE), ComboBox).SelectedIndex = 3
+            Click(w, "addSectionMenuItem")
             Assert.Equal(2, CType(DataController.getCorrosionCase().getModel(NameList.MODEL_NAME_PIPELINE), AbstractPipeline).getAllSections().Length)
         End Using
     End Sub
