@@ -264,15 +264,45 @@ Public Class ShellTests
     End Sub
 
     <Fact>
-    Public Sub AParametricRunsRateOverTheSweptTemperatureIsDrawn()
+    Public Sub APointRunsSpeciesCurveAtAChosenLayerAndAProfileAtTheLastOutputTimeAreDrawn()
+        AbstractModel.isLicenseValid = True
+        Using w As New multicorpWindowShell()
+            OpenSimulation(w, 1)
+            Dim result As SinglePointModelResult = RunToResults(w)
+            Dim species = result.getSpeciesNames()(0)
+            CType(Editor(w, "Analysis Type"), ComboBox).SelectedIndex = CorrosionResult.ANALYSIS_TYPE.History
+            CType(Editor(w, "Data"), ComboBox).SelectedItem = NameList.CONCENTRATION
+            Assert.Equal(species, CType(Editor(w, "Species"), ComboBox).SelectedItem)
+            AssertDrawn(w, result.getDataset(NameList.CONCENTRATION, 0, CorrosionResult.ANALYSIS_TYPE.History, species))
+            Dim index = CType(Editor(w, "Layer or Time"), ComboBox)
+            Assert.Equal(result.getNumOfLayers(), index.Items.Count)
+            index.SelectedIndex = index.Items.Count - 1
+            AssertDrawn(w, result.getDataset(NameList.CONCENTRATION, result.getNumOfLayers() - 1, CorrosionResult.ANALYSIS_TYPE.History, species))
+            Assert.NotEqual(result.getDataset(NameList.CONCENTRATION, 0, CorrosionResult.ANALYSIS_TYPE.History, species).getYValues(), Plot(w).getSeries()(0).getYValues())
+
+            CType(Editor(w, "Analysis Type"), ComboBox).SelectedIndex = CorrosionResult.ANALYSIS_TYPE.Profile
+            Assert.Equal(result.getNumOfLoops(), index.Items.Count)
+            index.SelectedIndex = index.Items.Count - 1
+            CType(Editor(w, "Data"), ComboBox).SelectedItem = NameList.PH_FROM_SIMULATION
+            AssertDrawn(w, result.getDataset(NameList.PH_FROM_SIMULATION, result.getNumOfLoops() - 1, CorrosionResult.ANALYSIS_TYPE.Profile))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AParametricRunsRateOverTheSweptTemperatureIsDrawnAtTheChosenValueOfTheSweptPh()
         AbstractModel.isLicenseValid = True
         Using w As New multicorpWindowShell()
             OpenSimulation(w, 2)
             Type(w, NameList.TEMPERATURE & "(V)", "40 80 3")
+            Type(w, NameList.PH & "(V)", "4 6 2")
             Dim result As MultiplexModelResult = RunToResults(w)
             CType(Editor(w, "Primary"), ComboBox).SelectedItem = NameList.TEMPERATURE
             AssertDrawn(w, result.getDataSet({NameList.TEMPERATURE, ""})(0))
             Assert.Equal({40.0, 60.0, 80.0}, Plot(w).getSeries()(0).getXValues())
+            Dim atPh4 = Plot(w).getSeries()(0).getYValues()
+            CType(Editor(w, NameList.PH & " value"), ComboBox).SelectedIndex = 1
+            AssertDrawn(w, result.getDataSet({NameList.TEMPERATURE, ""})(0))
+            Assert.NotEqual(atPh4, Plot(w).getSeries()(0).getYValues())
         End Using
     End Sub
 

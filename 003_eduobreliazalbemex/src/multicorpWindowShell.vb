@@ -402,9 +402,9 @@ Public Class multicorpWindowShell
     End Sub
 
     ''' <summary>
-    ''' What a loaded result can show, each choice drawn in the plot area: a point run's analysis type
-    ''' and curve, a parametric run's primary (and secondary) swept parameter, a line run's value along
-    ''' the pipeline.
+    ''' What a loaded result can show, each choice drawn in the plot area: a point run's analysis type,
+    ''' curve, species and layer or output time, a parametric run's primary (and secondary) swept
+    ''' parameter and the value of each other one, a line run's value along the pipeline.
     ''' </summary>
     Private Sub addResultChoices(ByVal result As CorrosionResult)
         If TypeOf result Is LineModelResult Then
@@ -415,18 +415,59 @@ Public Class multicorpWindowShell
             Dim primary = addChoice("Primary", batch.getDataNames())
             ' A second swept parameter gives one curve per value.
             Dim secondary = If(batch.getDataNames().Length > 1, addChoice("Secondary", {""}.Concat(batch.getDataNames()).ToArray()), New ComboBox())
+            ' Any other swept parameter is drawn at the value chosen for it.
+            Dim values As New Dictionary(Of String, ComboBox)
+            If batch.getDataNames().Length > 1 Then
+                For Each swept In batch.getDataNames()
+                    values(swept) = addChoice(swept & " value", batch.getValues(swept).Select(Function(v) v.ToString()).ToArray())
+                Next
+            End If
             Dim draw = Sub() runCommand(Sub()
+                                            For Each v In values
+                                                v.Value.Enabled = v.Key <> primary.Text AndAlso v.Key <> secondary.Text
+                                            Next
                                             If primary.SelectedIndex >= 0 Then showResultPlot(result, batch.getDataSet({primary.Text, secondary.Text}), primary.Text, NameList.CORROSION_RATE)
                                         End Sub)
             AddHandler primary.SelectedIndexChanged, draw
             AddHandler secondary.SelectedIndexChanged, draw
+            For Each v In values
+                Dim swept = v.Key, combo = v.Value
+                AddHandler combo.SelectedIndexChanged, Sub()
+                                                           runCommand(Sub() batch.selectData(swept, combo.SelectedIndex))
+                                                           draw()
+                                                       End Sub
+                combo.SelectedIndex = 0
+            Next
         ElseIf TypeOf result Is SinglePointModelResult Then
+            Dim point = CType(result, SinglePointModelResult)
             Dim type = addChoice("Analysis Type", [Enum].GetNames(GetType(CorrosionResult.ANALYSIS_TYPE)))
             type.SelectedIndex = result.CurrentAnalysisType
-            AddHandler type.SelectedIndexChanged, Sub() runCommand(Sub() result.selectAnalysisType(CType(type.SelectedIndex, CorrosionResult.ANALYSIS_TYPE)))
-            Dim data = addChoice("Data", {NameList.CORROSION_RATE, NameList.PH_FROM_SIMULATION, NameList.POROSITY, NameList.CORROSION_ALLOWANCE, NameList.OVERALL_CORROSION_RATE})
-            AddHandler data.SelectedIndexChanged, Sub() runCommand(Sub() showResultPlot(result, {CType(result, SinglePointModelResult).getDataset(data.Text, 0, result.CurrentAnalysisType)},
-                                                                                       If(result.CurrentAnalysisType = CorrosionResult.ANALYSIS_TYPE.Profile, NameList.DISTANCE, NameList.TIME), data.Text))
+            Dim data = addChoice("Data", {NameList.CORROSION_RATE, NameList.PH_FROM_SIMULATION, NameList.POROSITY, NameList.CONCENTRATION, NameList.FLUX, NameList.CORROSION_ALLOWANCE, NameList.OVERALL_CORROSION_RATE})
+            Dim species = addChoice("Species", If(point.getSpeciesNames(), {}))
+            If species.Items.Count > 0 Then species.SelectedIndex = 0
+            ' A History curve is taken at one layer, a Profile at one output time.
+            Dim index = addChoice("Layer or Time", {})
+            Dim listIndices = Sub()
+                                  index.Items.Clear()
+                                  If result.CurrentAnalysisType = CorrosionResult.ANALYSIS_TYPE.Profile Then
+                                      index.Items.AddRange(Enumerable.Range(0, point.getNumOfLoops()).Select(Function(i) point.getSimulationTime(i) & " " & Util.Units.Unit.MINUTE.getName()).ToArray())
+                                  Else
+                                      index.Items.AddRange(Enumerable.Range(0, point.getNumOfLayers()).Select(Function(i) point.getDistance(i) & " " & Util.Units.Unit.MICROMETER.getName()).ToArray())
+                                  End If
+                                  If index.Items.Count > 0 Then index.SelectedIndex = 0
+                              End Sub
+            listIndices()
+            Dim draw = Sub() runCommand(Sub()
+                                            If data.SelectedIndex >= 0 Then showResultPlot(result, {point.getDataset(data.Text, Math.Max(index.SelectedIndex, 0), result.CurrentAnalysisType, CStr(species.SelectedItem))},
+                                                                                           If(result.CurrentAnalysisType = CorrosionResult.ANALYSIS_TYPE.Profile, NameList.DISTANCE, NameList.TIME), data.Text)
+                                        End Sub)
+            AddHandler type.SelectedIndexChanged, Sub() runCommand(Sub()
+                                                                       result.selectAnalysisType(CType(type.SelectedIndex, CorrosionResult.ANALYSIS_TYPE))
+                                                                       listIndices()
+                                                                   End Sub)
+            AddHandler data.SelectedIndexChanged, draw
+            AddHandler species.SelectedIndexChanged, draw
+            AddHandler index.SelectedIndexChanged, draw
         End If
     End Sub
 
