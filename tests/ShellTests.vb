@@ -35,9 +35,9 @@ Public Class ShellTests
         MulticorpRunner.initialize()
         Using w As New multicorpWindowShell()
             w.setCase(New CorrosionCase("flow", Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & "\", AggregateModel.CaseAction.CREATE))
-            CType(w.Controls.Find(NameList.FLOW_TYPE, True).Single(), ComboBox).SelectedIndex = 1
+            CType(Editor(w, NameList.FLOW_TYPE), ComboBox).SelectedIndex = 1
             Assert.NotNull(DataController.getCorrosionCase().getModel(NameList.MODEL_TYPE_FLOW_MODEL))
-            Assert.Single(CType(w.Controls.Find("processTree", True).Single(), TreeView).Nodes.OfType(Of FlowProcNode)())
+            Assert.Single(CType(Editor(w, "processTree"), TreeView).Nodes.OfType(Of FlowProcNode)())
         End Using
     End Sub
 
