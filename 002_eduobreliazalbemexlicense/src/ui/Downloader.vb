@@ -50,6 +50,7 @@ Public Class Downloader
         installer.StartInfo.RedirectStandardError = True
         installer.StartInfo.UseShellExecute = False
         installer.EnableRaisingEvents = True
+        installer.SynchronizingObject = Me
         AddHandler installer.Exited, Sub(s, e)
                                          If installer.ExitCode = 0 Then
                                              Succeeded = True
