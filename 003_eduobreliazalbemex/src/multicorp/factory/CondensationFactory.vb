@@ -46,10 +46,12 @@ Namespace multicorp.factory
 
             End Select
 
-            model.setCorrosionCase(corrosionCase)
-            model.listenToModel(corrosionCase)
+            If model IsNot Nothing Then
+                model.setCorrosionCase(corrosionCase)
+                model.listenToModel(corrosionCase)
 
-            model.listenToPrerequisiteModels()
+                model.listenToPrerequisiteModels()
+            End If
 
             Return model
         End Function
