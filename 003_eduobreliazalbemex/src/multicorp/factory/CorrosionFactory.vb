@@ -38,7 +38,9 @@ Namespace multicorp.factory
         Public Function createModel(ByVal corrosionCase As basemodel.AbstractCase, ByVal simulationName As String, ByVal corrosionType As Integer) As basemodel.CorrosionModel
             Dim model As basemodel.CorrosionModel = genSimulationModelByType(corrosionCase, simulationName, corrosionType)
 
-            model.listenToPrerequisiteModels()
+            If Not model Is Nothing Then
+                model.listenToPrerequisiteModels()
+            End If
             Return model
         End Function
 
