@@ -31,6 +31,9 @@ Namespace multicorp.factory
         ''' </summary>
         Public Function createModel(ByVal corrosionCase As basemodel.AbstractCase, ByVal flowType As Integer) As basemodel.FlowModel
             Dim m As basemodel.FlowModel = genFlowModelByType(flowType)
+            If m Is Nothing Then
+                Return Nothing
+            End If
 
 
             m.setCorrosionCase(corrosionCase)
