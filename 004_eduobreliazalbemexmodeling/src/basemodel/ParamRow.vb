@@ -94,7 +94,7 @@ Public Class ParamRow
         End If
     End Function
     Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
-        Return New ParamRow(mParent, mModelName)
+        Return New ParamRow(parent, mModelName)
     End Function
     Public Overrides Sub cloneProperties(ByVal cloneObject As AbstractModel, ByVal cloneForDisplay As Boolean)
         MyBase.cloneProperties(cloneObject, cloneForDisplay)
