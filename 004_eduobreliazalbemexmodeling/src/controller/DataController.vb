@@ -225,6 +225,7 @@ Public Class DataController
 
     Public Shared Sub saveConfiguration(configDoc As XDocument)
         configDoc.Save(USER_CONFIGURATION_PATH)
+        configDocument = Nothing
     End Sub
     ''' <summary>
     ''' Does nothing when no configuration file exists.
@@ -234,7 +235,7 @@ Public Class DataController
             Return
         End If
 
-        ' The file is read on the first call only, and later calls reuse that document.
+        ' The file is read on the first call and after each save, and other calls reuse that document.
         If (configDocument Is Nothing) Then
             configDocument = XDocument.Load(USER_CONFIGURATION_PATH)
         End If
