@@ -249,7 +249,7 @@ Namespace globalresources
             Dim xDoc As XDocument = Nothing
 
             ' if it is .mcinput
-            If (InputFilePath.Contains(".mcinput")) Then
+            If (InputFilePath IsNot Nothing AndAlso InputFilePath.Contains(".mcinput")) Then
                 ' change case name
                 CaseName = CaseName.Replace(".mcinput", "")
 
@@ -267,8 +267,8 @@ Namespace globalresources
                 ' Clearing CaseDir makes InputFilePath Nothing, so the next saveMCORP asks for an
                 ' archive location instead of writing over the plain input file.
                 CaseDir = Nothing
-            ElseIf (InputFilePath.Contains(".mcorp")) Then
-                Dim archive As ZipFile = ZipFile.Read(InputFilePath)
+            ElseIf (InputFilePath IsNot Nothing AndAlso InputFilePath.Contains(".mcorp")) Then
+                Using archive As ZipFile = ZipFile.Read(InputFilePath)
 
                 ' every entry must land inside the temp folder
                 For Each entry As ZipEntry In archive
@@ -281,6 +281,7 @@ Namespace globalresources
 
                 ' extract file to temp folder
                 archive.ExtractAll(mtempFolderPath)
+                End Using
                 ' The archive must hold at least one .mcinput. With several, the first from
                 ' Directory.GetFiles is taken, and that order is not guaranteed.
                 Dim filePath As String() = getTempFilePathByType("*.mcinput")
@@ -374,7 +375,7 @@ Namespace globalresources
                     ' An empty archive folder puts each file at the root, so getInputStream
                     ' extracts it straight into the temp folder, where lookups search the top
                     ' level only.
-                    zip.AddFile(inputFilePaths(0), "")
+                    zip.AddFile(If(inputFile.Length > 0, inputFile, inputFilePaths(0)), "")
 
                     ' save output file
                     Dim outputFilePath As String = getLatestOutputFile()
@@ -492,12 +493,13 @@ Namespace globalresources
             Dim filePath As String = mtempFolderPath + CaseID + ".dat"
 
             'Create the new, empty data file.
-            Dim fs As Stream = New FileStream(filePath, FileMode.Create)
+            Using fs As Stream = New FileStream(filePath, FileMode.Create)
             ' FileMode.Create above replaces an earlier .dat file. BinaryFormatter needs every
             ' object reachable from cCase to be serializable, or Serialize throws.
             Dim formatter As New BinaryFormatter()
             formatter.Serialize(fs, cCase)
             fs.Close()
+            End Using
         End Sub
 
         Public Sub saveReport(ByVal filePath As String)
