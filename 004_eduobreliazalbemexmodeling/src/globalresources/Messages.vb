@@ -55,7 +55,7 @@ Public Class Messages
 
     ' trace
     Public Shared TRACE_PARAM_CREATED As String = "TRACE-0001 : Parameter {0} was created."
-    Public Shared TRACE_PARAM_CHANGED As String = "TRACE-0002 : Parameter {0} was changed to (1)."
+    Public Shared TRACE_PARAM_CHANGED As String = "TRACE-0002 : Parameter {0} was changed to {1}."
     Public Shared TRACE_CREATED_MODEL As String = "TRACE-0003 : Model {0} was created."
     Public Shared TRACE_CULTURE_INFO As String = "Current language is {0}."
 
@@ -64,7 +64,7 @@ Public Class Messages
 
     Public Shared TRACE_TRY_TO_SHOW_COMPONENTS As String = "TRACE-0007 : To build show corrosion related tabs and panels."
     Public Shared TRACE_BLD_TAB As String = "TRACE-0008 : To build tab for {0}."
-    Public Shared TRACE_BLD_PANEL As String = "TRACE-0009 : To build panel for {}."
+    Public Shared TRACE_BLD_PANEL As String = "TRACE-0009 : To build panel for {0}."
 
     ' warning
     Public Shared WARNING_OUT_OF_SOFT_LIMITS As String = "WARNING-0001 : the value of {0} ({1}) is out of soft limits ( {2} {3} ~ {4} {5})"
