@@ -29,7 +29,7 @@ Public Class MCFactory
     Public Shared Function generateParam(ByVal xDoc As XmlDocument, ByVal modelName As String, ByVal nodeId As String) As AbstractParameter
         Dim nd As XmlNode = Nothing
         nd = xDoc.GetElementById(nodeId)
-        nd = getNode(xDoc)
+        If nd Is Nothing Then nd = getNode(xDoc)
         If nd Is Nothing Then
             Trace.WriteLine("Warning: Xml Node was nothing, exiting." & vbCrLf & _
                             "ModelName: '" & modelName & "' | NodeId: '" & nodeId & "'" & vbCrLf & _
