@@ -129,6 +129,7 @@ Namespace param
             ' The combo position is stored directly as the option index, so the combo's items must
             ' be listed in the same order as mOptions.
             Dim newindex As Integer = tbb.SelectedIndex
+            If newindex < 0 Then Return False
             Dim oldindex As Integer = mCurrentIndex
 
             If mCurrentIndex <> newindex Then
@@ -179,9 +180,9 @@ Namespace param
 
             mCurrentIndex = Int32.Parse(mParamInputNode.Attribute("currentSelection").Value)
 
-            ' Only an index at or past the end of the options is rejected. For example, with 3
-            ' options a stored value of 3 keeps the previous index.
-            If mCurrentIndex >= getOptions.Length Then mCurrentIndex = tempIndex
+            ' A negative index or one at or past the end of the options is rejected. For example,
+            ' with 3 options a stored value of 3 keeps the previous index.
+            If mCurrentIndex < 0 OrElse mCurrentIndex >= getOptions.Length Then mCurrentIndex = tempIndex
 
         End Sub
 
