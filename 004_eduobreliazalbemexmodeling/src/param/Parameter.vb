@@ -269,7 +269,7 @@ Public Class Parameter
     Public Overloads Sub setValue(ByVal value As Double, ByVal currentUnit As Unit, Optional ByVal calculate As Boolean = True, Optional ByVal checkLimit As Boolean = True)
         If CheckHardLimit = False Then checkLimit = False
 
-        getValidityAgainstHardLimits(value, currentUnit, checkLimit)
+        getValidityAgainstHardLimits(convertToPramaValue(value, currentUnit), currentUnit, checkLimit)
         Dim tempValue As Double
         If Me.getDependingParam Is Nothing Then
             If TypeOf currentUnit Is MolPerLiter Then
@@ -300,6 +300,7 @@ Public Class Parameter
             Catch ex As OutOfHardLimitsException
                 Trace.WriteLine(ex.Message, TraceEventType.Error.ToString)
                 mParamValue = mOldValue
+                Return
             End Try
 
             If IsOutput Then
@@ -486,7 +487,7 @@ Public Class Parameter
         Return getViewValue(value, u, mParameterBaseUnit, isIntervalValue, displayFormat)
     End Function
 
-    Public Overloads Function getViewValue(ByVal value As Double, ByVal currentUnit As Unit, ByVal oldUnit As Unit, ByVal isIntervalValue As Boolean, ByVal displayFormat As String) As Double
+    Public Overloads Function getViewValue(ByVal value As Double, ByVal currentUnit As Unit, ByVal oldUnit As Unit, ByVal isIntervalValue As Boolean, ByVal displayFormat As String) As String
         Dim returnValue As Double = 0
         If Me.getDependingParam Is Nothing Then
             If TypeOf currentUnit Is MolPerLiter Then
