@@ -203,8 +203,11 @@ Namespace basemodel
                     caseFileSw.AutoFlush = True
                     ' Dispatched through getCorrosionCase, which returns Me here but is
                     ' overridable.
-                    getCorrosionCase().writeCaseFile(caseFileSw)
-                    caseFileSw.Close()
+                    Try
+                        getCorrosionCase().writeCaseFile(caseFileSw)
+                    Finally
+                        caseFileSw.Close()
+                    End Try
                     Trace.WriteLine("Case file was generated successfully and saved at " + saveDialog.FileName, TraceEventType.Information.ToString)
                 End If
             Catch caseFileEx As Exception
