@@ -333,9 +333,9 @@ Public MustInherit Class ChemistryModel
         O2_const = 856410
         Dim rho As Double = mCorrosionCase.getParameter(WATER_DENSITY).getDoubleValue
 
-        ' Log is the natural log. At a density of 1000 the density term vanishes because Log(1) =
+        ' Log10 is the base-10 log. At a density of 1000 the density term vanishes because Log10(1) =
         ' 0.
-        log_K0_water = lo_const + li_const / Temp + l2_const / Temp ^ 2 + l3_const / Temp ^ 3 + (l4_const + O_const / Temp + O2_const / (Temp ^ 2)) * Log(rho / 1000)
+        log_K0_water = lo_const + li_const / Temp + l2_const / Temp ^ 2 + l3_const / Temp ^ 3 + (l4_const + O_const / Temp + O2_const / (Temp ^ 2)) * Log10(rho / 1000)
 
         Return 10 ^ log_K0_water
     End Function
