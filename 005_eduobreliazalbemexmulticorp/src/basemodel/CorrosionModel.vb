@@ -167,7 +167,7 @@ Namespace basemodel
 
     Public Overridable Sub starSimulation() Implements simulateBehavior.starSimulation
         ' Order matters: listeners clear old data and the case is saved before prepareSimulation
-        ' runs. Exceptions are logged and not rethrown, and this method does not change
+        ' runs. Exceptions are logged and rethrown, and this method does not change
         ' mSimuState.
         Try
             'To clear the existing data
@@ -181,6 +181,7 @@ Namespace basemodel
             Trace.WriteLine("Simulation is started.", TraceEventType.Start.ToString)
         Catch ex As Exception
             Trace.WriteLine("Error occurs when starting simulation because of " & ex.Message & vbCrLf & ex.Source, TraceEventType.Information.ToString)
+            Throw
         End Try
     End Sub
 
