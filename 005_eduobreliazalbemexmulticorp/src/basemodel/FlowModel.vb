@@ -631,7 +631,7 @@ Namespace basemodel
             ' Every call overwrites MEG_GAS_CONTENT on the case. getFlashResultMEG and
             ' getMixedMolecularWeight both read it, so a later call starts from the value written
             ' here.
-            MyBase.mCorrosionCase.getParameter(NameList.MEG_GAS_CONTENT).setValue(partialP(12) * pressure, True)
+            MyBase.mCorrosionCase.getParameter(NameList.MEG_GAS_CONTENT).setValue(partialP(12), True)
 
             Dim mFlash As New flashCalculation
             Dim result As flashCalculation.results
@@ -1100,7 +1100,7 @@ Namespace basemodel
         Public Function calcReynoldsNumber() As Double 'mixture Re number
 
             Dim currSection As PipeSection = mCorrosionCase.getCurrentSection()
-            Return currSection.getDiameter() * calcTotalDensity() / calcTotalMul()
+            Return currSection.getDiameter() * getParameter(edu.obrelia.zalbemex.modeling.globalresources.NameList.MIXTURE_VELOCITY).getDoubleValue * calcTotalDensity() / calcTotalMul()
 
         End Function
 
