@@ -218,9 +218,9 @@ Namespace basemodel
                 fvaluex_first = m_Function.getFunctionValue(x_first, p, inputName)
                 x_second = x_first + tolerance
                 fvaluex_second = m_Function.getFunctionValue(x_second, p, inputName)
-                ' The test is <= 0, so an exact zero on a grid point satisfies the steps on both
-                ' sides of it, and that root is recorded twice.
-                If fvaluex_first * fvaluex_second <= 0.0 Then  'there is a solution in the interval(x_first, x_second)
+                ' An exact zero on a grid point is recorded once, on the step that ends at it, or on
+                ' the first step when it lies on the low bound.
+                If fvaluex_first * fvaluex_second < 0.0 OrElse fvaluex_second = 0.0 OrElse (fvaluex_first = 0.0 AndAlso x_first = m_lowbound) Then  'there is a solution in the interval(x_first, x_second)
                     m_NofSolutions += 1
                     ReDim Preserve m_lowInterval(UBound(m_lowInterval) + 1)
                     m_lowInterval(UBound(m_lowInterval)) = x_first
