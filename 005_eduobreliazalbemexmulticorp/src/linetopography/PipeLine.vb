@@ -371,6 +371,10 @@ Namespace linetopography
             ' Sections are calculated before the done flag is set and before the corrosion model
             ' runs, which follows the pipeline calculation.
             calculate()
+            If Not mIsCalculationDone Then
+                updateState()
+                Return
+            End If
             'set calculation done flag to true. 
             mIsCalculationDone = True
             'finally to update state.
@@ -395,11 +399,13 @@ Namespace linetopography
                     getSection(i).setInputsAndOutputs()
                     getSection(i).calculating()
                 Next
+                mIsCalculationDone = True
                 sb = String.Format(Messages.TRACE_MODEL_CALCULATION_DONE, NameList.MODEL_TYPE_PIPELINE)
                 Trace.WriteLine(sb, TraceEventType.Stop.ToString)
                 Trace.WriteLine(sb, TraceEventType.Information.ToString)
             Catch ex As Exception
                 Trace.WriteLine("ERROR: " & NameList.MODEL_TYPE_PIPELINE & " calculation failed!", TraceEventType.Error.ToString)
+                mIsCalculationDone = False
             End Try
         End Sub
 
@@ -511,7 +517,7 @@ Namespace linetopography
         Public Overloads Sub addSection(modelName As String, selectedSec As PipeSection,
                               pos As ParamTable.Placement,
                               Optional displayName As String = Nothing)
-            Dim p As PipeSection = selectedSec
+            Dim p As PipeSection = Nothing
             Try
                 Dim table As ParamTable = Nothing
 
@@ -531,7 +537,20 @@ Namespace linetopography
                     table = DirectCast(getParamGroup(NameList.PIPELINE_CONTROL_PANEL), ParamTable)
                     ' New rows are keyed by modelName in the section table, so the name must not
                     ' be in use already.
+                    Dim sections() As ParamGroup = getAllSections()
                     p = table.addNewRow(modelName)
+                    If selectedSec IsNot Nothing AndAlso pos <> ParamTable.Placement.AT_END Then
+                        Dim newOrder = selectedSec.DisplayOrder
+                        Dim firstMoved As Integer = Array.IndexOf(sections, selectedSec)
+                        If pos = ParamTable.Placement.AFTER Then
+                            newOrder += 1
+                            firstMoved += 1
+                        End If
+                        For i As Integer = firstMoved To sections.Length - 1
+                            sections(i).DisplayOrder += 1
+                        Next
+                        p.DisplayOrder = newOrder
+                    End If
                 End If
                 If Not displayName Is Nothing Then
                     p.DisplayName = displayName
@@ -563,7 +582,7 @@ Namespace linetopography
             'Index of the section you are going to delete,
             'after the deletion, the section after it would move up to it's index
             Dim delSecIdx As Integer = Array.IndexOf(getAllSections(), mSelectedSection)
-            removeSection(mSelectedSection)
+            removeSection(mSelectedSection, notify)
 
             'If the last section is selected, set it to null
             'then the second last will be selected automatically
