@@ -228,7 +228,7 @@ Namespace postprocessing
         ' This is the method that selects current analysis
 
         If at = ANALYSIS_TYPE.Dynamic Then
-            Dim diaOpenFile As New OpenFileDialog()
+            Using diaOpenFile As New OpenFileDialog()
             diaOpenFile.Title = "Select Output File"
             diaOpenFile.Filter = NameList.FILTER_MULTICORP_OUTPUT
             diaOpenFile.ShowDialog()
@@ -236,6 +236,7 @@ Namespace postprocessing
             If Not String.IsNullOrEmpty(diaOpenFile.FileName) Then
                 doLoadData(diaOpenFile.FileName)
             End If
+            End Using
         Else
             ' Must change analysis type here
             CurrentAnalysisType = at
