@@ -183,11 +183,11 @@ Namespace postprocessing
 
                         tokens = line.Split(_inputCultureInfo.TextInfo.ListSeparator)
 
-                        ' The key joins every token except the last, with no separator and in
-                        ' column order. buildIds must join values in the same order to find the
-                        ' row.
+                        ' The key joins the parsed value of every token except the last, each
+                        ' followed by "|", in column order. buildIds must join values the same way
+                        ' to find the row.
                         For i = 0 To tokens.Length - 2
-                            strline = strline & tokens(i)
+                            strline = strline & Double.Parse(tokens(i), _inputCultureInfo.NumberFormat).ToString() & "|"
                         Next
 
                         Dim indexedline(Me.varyParamNames.Count - 1) As String
@@ -224,6 +224,8 @@ Namespace postprocessing
                 ' Nothing is rethrown. The caller only sees this trace message, and mHasData keeps
                 ' its earlier value.
                 System.Diagnostics.Trace.WriteLine("Failed to load data for current multiplex model.", TraceEventType.Error.ToString)
+            Finally
+                If outputFileReader IsNot Nothing Then outputFileReader.Close()
             End Try
 
         End Sub
@@ -295,17 +297,17 @@ Namespace postprocessing
 
                             'Check for matching index of parameter
                             If (k = i_index) Then
-                                ' A key matches a file row only if Double.ToString in the current
-                                ' culture reproduces the file's text. For example, "0.50" in the
-                                ' file is not found as "0.5".
-                                portion = portion + (i_arr(i).ToString())
+                                ' Row keys are built from parsed values, so the file's number
+                                ' text and culture do not affect matching. Each value is
+                                ' followed by "|".
+                                portion = portion + (i_arr(i).ToString()) + "|"
                             ElseIf (k = j_index) Then
-                                portion = portion + (j_arr(j).ToString())
+                                portion = portion + (j_arr(j).ToString()) + "|"
                             Else
                                 ' Parameters not being plotted use the value picked in the GUI.
                                 ' Each selection must be a valid index into that parameter's
                                 ' array.
-                                portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString()
+                                portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString() + "|"
                             End If
                         Next
                         section.Add(portion)
@@ -319,9 +321,9 @@ Namespace postprocessing
                     portion = ""
                     For k = 0 To Me.varyParamNames.Length - 1
                         If (k = i_index) Then
-                            portion = portion + (i_arr(i).ToString())
+                            portion = portion + (i_arr(i).ToString()) + "|"
                         Else
-                            portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString()
+                            portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString() + "|"
                         End If
                     Next
                     section.Add(portion)
@@ -334,9 +336,9 @@ Namespace postprocessing
                     portion = ""
                     For k = 0 To Me.varyParamNames.Length - 1
                         If (k = j_index) Then
-                            portion = portion + (j_arr(j).ToString())
+                            portion = portion + (j_arr(j).ToString()) + "|"
                         Else
-                            portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString()
+                            portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString() + "|"
                         End If
                     Next
                     section.Add(portion)
@@ -345,7 +347,7 @@ Namespace postprocessing
             Else  'one-value
                 Dim section As New ArrayList
                 For k = 0 To Me.varyParamNames.Length - 1
-                    portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString()
+                    portion = portion + Me.valsTable(Me.varyParamNames(k))(Me.varyValsSelections(k)).ToString() + "|"
                 Next
                 section.Add(portion)
                 ids.Add(section)
@@ -493,9 +495,9 @@ Namespace postprocessing
             ' The clone shares the same reader object.
             _temp.outputFileReader = Me.outputFileReader
             _temp.mCorrosionResultName = CType(Me.mCorrosionResultName.Clone, String)
-            ' varyValsSelections is Nothing until a header has been loaded, so cloning before that
-            ' throws.
-            _temp.varyValsSelections = CType(varyValsSelections.Clone(), Integer())
+            ' varyValsSelections is Nothing until a header has been loaded, so it is copied only
+            ' when set.
+            If varyValsSelections IsNot Nothing Then _temp.varyValsSelections = CType(varyValsSelections.Clone(), Integer())
             ' Hashtable.Clone is shallow, so the value arrays and key arrays are shared with the
             ' copy.
             _temp.valsTable = CType(valsTable.Clone(), Hashtable)
@@ -505,7 +507,7 @@ Namespace postprocessing
             _temp.curSecondarySelection = curSecondarySelection
             _temp.curPrimarySelection = curPrimarySelection
 
-            _temp.varyValsSelections = CType(varyValsSelections.Clone, Integer())
+            If varyValsSelections IsNot Nothing Then _temp.varyValsSelections = CType(varyValsSelections.Clone, Integer())
             _temp.curSecondarySelection = curSecondarySelection
             _temp.curPrimarySelection = curPrimarySelection
 
