@@ -181,6 +181,13 @@ Public Class Worksheet
         End Get
     End Property
 
+    ''' <summary>The range between two cells, e.g. Range(Cells(2, 1), Cells(2, 6)).</summary>
+    Public ReadOnly Property Range(cell1 As Range, cell2 As Range) As Range
+        Get
+            Return New Range(Me, Math.Min(cell1.mRow1, cell2.mRow1), Math.Min(cell1.mCol1, cell2.mCol1), Math.Max(cell1.mRow2, cell2.mRow2), Math.Max(cell1.mCol2, cell2.mCol2))
+        End Get
+    End Property
+
     Default Public ReadOnly Property Item(address As String) As Range Implements _Worksheet.Item
         Get
             Return Range(address)
@@ -203,7 +210,7 @@ End Class
 
 Public Class Range
     Private ReadOnly mSheet As Worksheet
-    Private ReadOnly mRow1, mCol1, mRow2, mCol2 As Integer
+    Friend ReadOnly mRow1, mCol1, mRow2, mCol2 As Integer
 
     Friend Sub New(sheet As Worksheet, row1 As Integer, col1 As Integer, row2 As Integer, col2 As Integer)
         mSheet = sheet : mRow1 = row1 : mCol1 = col1 : mRow2 = row2 : mCol2 = col2

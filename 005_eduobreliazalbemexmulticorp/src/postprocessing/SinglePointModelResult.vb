@@ -83,9 +83,8 @@ Namespace postprocessing
         Dim culture As New System.Globalization.CultureInfo("en-US")
         Dim numOfSpecs As Integer
         Try
-            ' Only the loop list is cleared. An exception partway through leaves the loops read
-            ' before it, while speciesNames, mLayer and the state flags keep whatever they already
-            ' held.
+            ' Only the loop list is cleared here. An exception partway through is handled in the
+            ' catch below, which empties the loops, speciesNames and mLayer and clears mHasData.
             dataOfLoops.Clear()
             outputFileReader = New StreamReader(newPath)
             Do While (outputFileReader.Peek() >= 0)
@@ -141,7 +140,7 @@ Namespace postprocessing
             ' NFL, the layer count used by every profile getter and getNumOfLayers, comes from the
             ' length of the first loop's first concentration row, not from the #Layers row (NY).
             ' With no #Loop block or no species this throws, the catch below runs, and mHasData is
-            ' left unchanged.
+            ' cleared.
             NFL = CType(dataOfLoops(0), LoopResult).Species_Concentration(0).Length
 
             outputFileReader.Close()
@@ -156,6 +155,12 @@ Namespace postprocessing
             Trace.WriteLine("Successfully loaded output data", TraceEventType.Information.ToString)
 
         Catch ex As Exception
+            If outputFileReader IsNot Nothing Then outputFileReader.Close()
+            dataOfLoops.Clear()
+            speciesNames = Nothing
+            mLayer = Nothing
+            NFL = 0
+            CorrosionResult.mHasData = False
             Trace.WriteLine("Failed to load output data", TraceEventType.Error.ToString)
         End Try
     End Sub
@@ -168,15 +173,15 @@ Namespace postprocessing
     Public Overloads Sub selectAnalysisType(ByVal a As CorrosionResult.ANALYSIS_TYPE)
 
         If a = CorrosionResult.ANALYSIS_TYPE.Dynamic Then
-            Dim openFile As New Windows.Forms.OpenFileDialog
+            Using openFile As New Windows.Forms.OpenFileDialog
             openFile.Title = "Select Output File"
 
 
             openFile.Filter = NameList.FILTER_MULTICORP_OUTPUT
-            openFile.ShowDialog()
-            If openFile.FileName IsNot Nothing Then
+            If openFile.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso openFile.FileName <> "" Then
                 doLoadData(openFile.FileName)
             End If
+            End Using
 
         Else
             CurrentAnalysisType = a
@@ -623,11 +628,11 @@ Namespace postprocessing
         sheet.Cells(rowColumn(0), rowColumn(1) + 1).Value = NameList.CORROSION_RATE
         sheet.Cells(rowColumn(0), rowColumn(1) + 2).Value = NameList.PH
         sheet.Cells(rowColumn(0), rowColumn(1) + 3).Value = NameList.POROSITY
-        sheet.Range("A1:F1").Style = "Heading 3"
+        sheet.Range(sheet.Cells(rowColumn(0), rowColumn(1)), sheet.Cells(rowColumn(0), rowColumn(1) + 5)).Style = "Heading 3"
         rowColumn(0) = rowColumn(0) + 1
         sheet.Cells(rowColumn(0), rowColumn(1)).Value = Unit.MINUTE.getName
         sheet.Cells(rowColumn(0), rowColumn(1) + 1).Value = Unit.MM_PER_YEAR.getName
-        sheet.Range("A1:F1").Style = "Heading 4"
+        sheet.Range(sheet.Cells(rowColumn(0), rowColumn(1)), sheet.Cells(rowColumn(0), rowColumn(1) + 5)).Style = "Heading 4"
         For i As Integer = 0 To dataOfLoops.Count - 1
             Dim c As LoopResult = dataOfLoops(i)
 
@@ -661,9 +666,9 @@ Namespace postprocessing
         sp.outputFileReader = Me.outputFileReader
         sp.mCorrosionResultName = mCorrosionResultName.Clone()
         sp.NFL = Me.NFL
-        sp.data = data.Clone()
-        sp.speciesNames = speciesNames.Clone()
-        sp.mLayer = mLayer.Clone()
+        If data IsNot Nothing Then sp.data = data.Clone()
+        If speciesNames IsNot Nothing Then sp.speciesNames = speciesNames.Clone()
+        If mLayer IsNot Nothing Then sp.mLayer = mLayer.Clone()
         sp.dataOfLoops = dataOfLoops.Clone()
         sp.CurrentAnalysisType = Me.CurrentAnalysisType
 
