@@ -64,8 +64,8 @@ Namespace process
                     Case CorrosionModel.SIMULATION_STATE.Finished
                         markState(ModelState.SIMULATION_FINISHED)
                 End Select
+                identifyNodeState()
             End If
-            identifyNodeState()
         End Sub
 
         Public Sub onVaryingParameterSelectionChanged() Implements edu.obrelia.zalbemex.modeling.observer.VaryingParameterSelectionListener.onVaryingParameterSelectionChanged
