@@ -142,6 +142,8 @@ Namespace postprocessing
             Trace.WriteLine("Finished loading output data.", TraceEventType.Information.ToString())
         Catch e2 As Exception
             Trace.WriteLine("Failed to load data for current line model.", TraceEventType.Error.ToString())
+        Finally
+            If outputFileReader IsNot Nothing Then outputFileReader.Close()
         End Try
     End Sub
 
@@ -191,7 +193,7 @@ Namespace postprocessing
             If Me.getCorrosionCase.getParameter(NameList.CORROSION_TYPE).getStringValue.Equals(NameList.TLC_CORROSION) Then
                 sheet.Cells(startingRowColumn(0), startingRowColumn(1) + 8 + extraColCounter).Value = NameList.CONDENSATION_RATE
             End If
-            sheet.Range("A1:K1").Style = "Heading 3"
+            sheet.Range(sheet.Cells(startingRowColumn(0), startingRowColumn(1)), sheet.Cells(startingRowColumn(0), startingRowColumn(1) + 10)).Style = "Heading 3"
 
             'Write units 
             startingRowColumn(0) += 1
@@ -202,7 +204,7 @@ Namespace postprocessing
             If Me.getCorrosionCase.getParameter(NameList.CORROSION_TYPE).getStringValue.Equals(NameList.TLC_CORROSION) Then
                 sheet.Cells(startingRowColumn(0), startingRowColumn(1) + 8 + extraColCounter).Value = Unit.condensation_rate_units(0).ToString
             End If
-            sheet.Range("A1:K1").Style = "Heading 4"
+            sheet.Range(sheet.Cells(startingRowColumn(0), startingRowColumn(1)), sheet.Cells(startingRowColumn(0), startingRowColumn(1) + 10)).Style = "Heading 4"
 
             ' Data rows begin one row below the units row.
             For Each responseData As PointResult In Me.allLineRunData
