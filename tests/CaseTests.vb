@@ -7,6 +7,7 @@ Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.linetopography
 Imports edu.obrelia.zalbemex.multicorp.corrcase
+Imports edu.obrelia.zalbemex.util.units
 Imports Xunit
 
 Public Class CaseTests
@@ -53,6 +54,14 @@ Public Class CaseTests
     End Sub
 
     <Fact>
+    Public Sub AValueEnteredInAnotherUnitIsHeldToTheLimitsOfItsBaseUnit()
+        Dim temperature As Parameter = cc.getParameter(NameList.TEMPERATURE)
+        temperature.setValue(300.0, Unit.KELVIN)
+        Assert.Equal(26.85, temperature.getDoubleValue(), 6)
+        Assert.Throws(Of OutOfHardLimitsException)(Sub() temperature.setValue(200.0, Unit.KELVIN))
+    End Sub
+
+    <Fact>
     Public Sub ASectionAddedToThePipelineEndsWhereItsLengthAndInclinationLead()
         Dim line As New PipeLine()
         line.readDefaultValue()
@@ -93,6 +102,8 @@ Public Class CaseTests
         Assert.InRange(pH1, 3.7, 4.2)
         Assert.Equal(0.5, pH01 - pH1, 1)
         Assert.True(water.getParameter(NameList.WATER_SPEC_HCO3).getDoubleValue() > 0)
+        ' Marshall-Franck at 60 °C and 983.2 kg/m3: pKw 13.03.
+        Assert.Equal(13.03, -Math.Log10(water.getK_water()), 2)
     End Sub
 
 End Class

@@ -73,6 +73,14 @@ Public Class FileTests
             Assert.Equal(5.5, reopened.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.PH).getDoubleValue(), 6)
             Assert.Equal("MulticorpModel", reopened.getModel(NameList.MODEL_TYPE_CORROSION_MODEL).GetType().Name)
         Next
+
+        ' A case saved before its simulation type is chosen opens again.
+        Dim unchosen As New CorrosionCase("Case2", dir, AggregateModel.CaseAction.CREATE)
+        DataController.setCorrosionCase(unchosen)
+        unchosen.selectFlowType(1, False)
+        unchosen.selectCorrosionType(1)
+        unchosen.save(False, False)
+        Assert.Equal(0, New CorrosionCase(dir & "Case2" & NameList.MULTICORP_ARCHIVE_FILE_EXT, AggregateModel.CaseAction.OPEN).getParameter(NameList.SIMU_TYPE).getIntegerValue())
     End Sub
 
     <Fact>

@@ -93,6 +93,21 @@ Public Class RunTests
         Dim rates = sweep.getDataSet({NameList.TEMPERATURE, ""})(0).getYValues()
         Assert.True(rates(0) < rates(1) AndAlso rates(1) < rates(2))
         Assert.Equal(60.0, cc.getParameter(NameList.TEMPERATURE).getDoubleValue())
+
+        ' Rows whose values join to the same text (2 and 22, 22 and 2) each keep their rate.
+        For Each name In {NameList.TEMPERATURE, NameList.TOTAL_PRESSURE}
+            Dim p As LinearRangeParameter = batch.getRequiredDoubleParametersInGroup().SelectMany(Function(g) g.getAllParameters().Cast(Of LinearRangeParameter)()).
+                First(Function(r) r.BaseParam.ParamName = name)
+            p.XMLInputNode = <VaryingParameter isVisible="true" minValue="2" maxValue="22" numOfPoints="2"/>
+            p.readParamInputAttributes()
+        Next
+        batch.onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
+        finished.Reset()
+        Assert.True(Run(batch))
+        Dim curves = CType(Result, MultiplexModelResult).getDataSet({NameList.TEMPERATURE, NameList.TOTAL_PRESSURE})
+        Assert.Equal(2, curves.Length)
+        Assert.All(curves.SelectMany(Function(c) c.getYValues()), Sub(r) Assert.InRange(r, 0.1, 20.0))
+        Assert.True(curves(0).getYValues()(1) > curves(0).getYValues()(0))
     End Sub
 
     <Fact>
