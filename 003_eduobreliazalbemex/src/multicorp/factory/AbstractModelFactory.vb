@@ -23,7 +23,7 @@ Namespace multicorp.factory
                 Case AbstractModels.CORROSION
                     Return CorrosionFactory.getCorrosionFactory()
                 Case AbstractModels.COMPOSITION
-                    Return CompositionFactory.getCorrosionFactory()
+                    Return CompositionFactory.getCompositionFactory()
             End Select
             Return Nothing
         End Function

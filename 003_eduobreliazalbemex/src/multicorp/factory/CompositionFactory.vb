@@ -4,8 +4,8 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
 
 Namespace multicorp.factory
     ''' <summary>
-    ''' Builds the water-chemistry composition model. Its accessor is named getCorrosionFactory but
-    ''' returns this class's shared instance.
+    ''' Builds the water-chemistry composition model. getCompositionFactory returns this class's
+    ''' shared instance.
     ''' </summary>
     Public NotInheritable Class CompositionFactory
         Inherits AbstractModelFactory
@@ -18,7 +18,7 @@ Namespace multicorp.factory
         Public Shared compositionFactory As CompositionFactory = Nothing
 #End Region
 #Region "Region of Singleton"
-        Public Shared Function getCorrosionFactory() As CompositionFactory
+        Public Shared Function getCompositionFactory() As CompositionFactory
             If compositionFactory Is Nothing Then
                 compositionFactory = New CompositionFactory
             End If

@@ -4,8 +4,8 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
 
 Namespace multicorp.factory
     ''' <summary>
-    ''' Builds the free composition model. Its accessor is named getCorrosionFactory but returns
-    ''' this class's shared instance.
+    ''' Builds the free composition model. getFreeCompositionFactory returns this class's shared
+    ''' instance.
     ''' </summary>
     Public NotInheritable Class FreeCompositionFactory
         Inherits AbstractModelFactory
@@ -19,7 +19,7 @@ Namespace multicorp.factory
 
 #End Region
 #Region "Region of Singleton"
-        Public Shared Function getCorrosionFactory() As FreeCompositionFactory
+        Public Shared Function getFreeCompositionFactory() As FreeCompositionFactory
             If compositionFactory Is Nothing Then
                 compositionFactory = New FreeCompositionFactory
             End If
