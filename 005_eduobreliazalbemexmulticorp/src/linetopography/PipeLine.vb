@@ -368,20 +368,14 @@ Namespace linetopography
         Public Overrides Sub calculating()
             'Programmatically calculation;
             Trace.WriteLine(String.Format(Messages.TRACE_MODEL_CALCULATION_STARTED, NameList.MODEL_NAME_PIPELINE), TraceEventType.Start.ToString)
-            ' Sections are calculated before the done flag is set and before the corrosion model
-            ' runs, which follows the pipeline calculation.
+            ' calculate sets the done flag when every section is calculated; only then does the
+            ' corrosion model run, which follows the pipeline calculation.
             calculate()
-            If Not mIsCalculationDone Then
-                updateState()
-                Return
-            End If
-            'set calculation done flag to true. 
-            mIsCalculationDone = True
             'finally to update state.
             updateState()
 
             Dim cm As CorrosionModel = CType(DataController.getCorrosionCase().getModel(NameList.MODEL_NAME_CORROSION_MODEL), CorrosionModel)
-            If (cm IsNot Nothing) Then
+            If (cm IsNot Nothing) AndAlso mIsCalculationDone Then
                 cm.calculating()
             End If
 
