@@ -81,8 +81,9 @@ Public Class RunTests
     <Fact>
     Public Sub AParametricRunGivesARatePerValueOfTheSweptParameter()
         Dim batch As MultiPlexModel = Choose(1, 1, 2)
-        Dim t As LinearRangeParameter = batch.getRequiredDoubleParametersInGroup().SelectMany(Function(g) g.getAllParameters().Cast(Of LinearRangeParameter)()).
-            First(Function(p) p.BaseParam.ParamName = NameList.TEMPERATURE)
+        Dim swept = Function(name As String) batch.getRequiredDoubleParametersInGroup().SelectMany(Function(g) g.getAllParameters().Cast(Of LinearRangeParameter)()).
+            First(Function(p) p.BaseParam.ParamName = name)
+        Dim t As LinearRangeParameter = swept(NameList.TEMPERATURE)
         t.XMLInputNode = <VaryingParameter isVisible="true" minValue="40" maxValue="80" numOfPoints="3"/>
         t.readParamInputAttributes()
         batch.onVaryingParamsSelectionChanged(New List(Of LinearRangeParameter), New List(Of LinearRangeParameter))
@@ -96,8 +97,7 @@ Public Class RunTests
 
         ' Rows whose values join to the same text (2 and 22, 22 and 2) each keep their rate.
         For Each name In {NameList.TEMPERATURE, NameList.TOTAL_PRESSURE}
-            Dim p As LinearRangeParameter = batch.getRequiredDoubleParametersInGroup().SelectMany(Function(g) g.getAllParameters().Cast(Of LinearRangeParameter)()).
-                First(Function(r) r.BaseParam.ParamName = name)
+            Dim p As LinearRangeParameter = swept(name)
             p.XMLInputNode = <VaryingParameter isVisible="true" minValue="2" maxValue="22" numOfPoints="2"/>
             p.readParamInputAttributes()
         Next
