@@ -81,6 +81,12 @@ Public Class FileTests
         unchosen.selectCorrosionType(1)
         unchosen.save(False, False)
         Assert.Equal(0, New CorrosionCase(dir & "Case2" & NameList.MULTICORP_ARCHIVE_FILE_EXT, AggregateModel.CaseAction.OPEN).getParameter(NameList.SIMU_TYPE).getIntegerValue())
+        ' So does one saved before its flow type is chosen.
+        Dim noFlow As New CorrosionCase("Case3", dir, AggregateModel.CaseAction.CREATE)
+        DataController.setCorrosionCase(noFlow)
+        noFlow.selectCorrosionType(1)
+        noFlow.save(False, False)
+        Assert.Equal(0, New CorrosionCase(dir & "Case3" & NameList.MULTICORP_ARCHIVE_FILE_EXT, AggregateModel.CaseAction.OPEN).getParameter(NameList.FLOW_TYPE).getIntegerValue())
     End Sub
 
     <Fact>

@@ -75,7 +75,12 @@ Public Class RunTests
 
     <Fact>
     Public Sub APointRunWithoutAFlowDoesNotStart()
-        AssertDoesNotStart(Choose(0, 1, 1))
+        Dim model = Choose(0, 1, 1)
+        AssertDoesNotStart(model)
+
+        ' The flow type chosen after the simulation type lets the run start.
+        cc.selectFlowType(1, False)
+        Assert.True(Run(model))
     End Sub
 
     <Fact>

@@ -252,7 +252,7 @@ Public Class CorrosionCase
     End Function
 
     Public Shared Function createInstance() As CorrosionCase
-        Return New CorrosionCase("", CaseAction.CREATE)
+        Return New CorrosionCase(Nothing, NameList.APP_TEMP_FOLDER_PATH, CaseAction.CREATE)
     End Function
 
     Public Overrides Sub useCompositionModel(ByVal useEmptyModel As Boolean)
@@ -540,7 +540,9 @@ Public Class CorrosionCase
                 '-- to overcome case when simulation type changed chem system need to reapply some kind of calculation
                 getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).doCalculation()
 
-                getModel(NameList.MODEL_TYPE_FLOW_MODEL).doCalculation()
+                If Not getModel(NameList.MODEL_TYPE_FLOW_MODEL) Is Nothing Then
+                    getModel(NameList.MODEL_TYPE_FLOW_MODEL).doCalculation()
+                End If
 
                 setLinearRangeParamsForSim()
 
@@ -802,22 +804,23 @@ Public Class CorrosionCase
 
             '-- Importing the pipeline model's pipe properties into flow model
             mPipelineModel.IsVisible = False
-            getModel(NameList.MODEL_TYPE_FLOW_MODEL).importParamGroups(mPipelineModel, "Pipe Properties")
-
-            getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParamGroup("Pipe Properties").DisplayOrder = 1
-
+            '-- A case saved before its flow type was chosen has no flow model
             If Not getModel(NameList.MODEL_TYPE_FLOW_MODEL) Is Nothing Then
+                getModel(NameList.MODEL_TYPE_FLOW_MODEL).importParamGroups(mPipelineModel, "Pipe Properties")
+
+                getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParamGroup("Pipe Properties").DisplayOrder = 1
+
                 getModel(NameList.MODEL_TYPE_FLOW_MODEL).readInputValue(inputDoc)
+
+                '-- Register the flow model as listener
+                getParameter(NameList.TEMPERATURE).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
+                getParameter(NameList.TOTAL_PRESSURE).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
+
+
+                getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
+                getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.SECTION_DIAMETER).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
+                getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.SHOW_LESS).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
             End If
-
-            '-- Register the flow model as listener
-            getParameter(NameList.TEMPERATURE).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
-            getParameter(NameList.TOTAL_PRESSURE).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
-
-
-            getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
-            getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.SECTION_DIAMETER).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
-            getModel(NameList.MODEL_TYPE_FLOW_MODEL).getParameter(NameList.SHOW_LESS).registerListener(getModel(NameList.MODEL_TYPE_FLOW_MODEL))
 
             '-- Create Condensation model
             Dim corrTypeOpt As Integer = getParameter(NameList.CORROSION_TYPE).getIntegerValue
