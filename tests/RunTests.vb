@@ -113,6 +113,14 @@ Public Class RunTests
         Assert.Equal(2, curves.Length)
         Assert.All(curves.SelectMany(Function(c) c.getYValues()), Sub(r) Assert.InRange(r, 0.1, 20.0))
         Assert.True(curves(0).getYValues()(1) > curves(0).getYValues()(0))
+
+        ' An output cut off in its last row does not load, and the rows before it are not kept.
+        Dim output = cc.fileManager.getLatestOutputFile()
+        Dim text = IO.File.ReadAllText(output).TrimEnd()
+        IO.File.WriteAllText(output, text.Substring(0, text.LastIndexOfAny({","c, ";"c}) + 1))
+        Result.loadCurrentData()
+        Assert.Equal(AbstractModel.ModelState.NotStarted, Result.getLoadState())
+        Assert.False(Result.hasData())
     End Sub
 
     <Fact>

@@ -221,8 +221,10 @@ Namespace postprocessing
                 System.Diagnostics.Trace.WriteLine("Finished loading output data.", TraceEventType.Information.ToString)
 
             Catch ex As Exception
-                ' Nothing is rethrown. The caller only sees this trace message, and mHasData keeps
-                ' its earlier value.
+                ' Nothing is rethrown. The caller sees this trace message, and the swept values read
+                ' so far are dropped and the data marked as not loaded.
+                If valsTable IsNot Nothing Then valsTable.Clear()
+                mHasData = False
                 System.Diagnostics.Trace.WriteLine("Failed to load data for current multiplex model.", TraceEventType.Error.ToString)
             Finally
                 If outputFileReader IsNot Nothing Then outputFileReader.Close()
