@@ -82,6 +82,16 @@ Public Class CaseTests
         Assert.Equal(100.0, first.getParameter("End Point", NameList.END_Y_PARAMETER).getDoubleValue(), 6)
         Assert.Equal({"Section 0", "Section 1"}, line.getAllSections().Select(Function(g) g.ModelName).OrderBy(Function(n) n))
         Assert.Equal(1 + 2 + 10, line.getTotalPointCount())
+
+        ' A section entered by its end point keeps its steps over the length that point gives.
+        Dim second As PipeSection = line.getSection(0)
+        second.getParameter(NameList.SECTION_INPUT_TYPE).setValue(1, False)
+        second.getParameter("End Point", NameList.END_X_PARAMETER).setValue(30.0, False)
+        second.getParameter("End Point", NameList.END_Y_PARAMETER).setValue(40.0, False)
+        second.getParameter(NameList.PIPESECTION_NUMBER_STEP).setValue(1.0, False)
+        line.calculating()
+        Assert.Equal(50.0, second.getLength(), 6)
+        Assert.Equal(1.0, second.getParameter(NameList.PIPESECTION_NUMBER_STEP).getDoubleValue())
     End Sub
 
     <Fact>

@@ -52,10 +52,6 @@ Public Class PipeSection
             line.getSection(ind).getParameter("Start Point", NameList.START_Y_PARAMETER).setValue(line.getSection(ind - 1).getParameter("End Point", NameList.END_Y_PARAMETER).getDoubleValue(), True, True)
         End If
 
-        ' This step reads the stored section length. In the end-point input mode, that length is
-        ' only refreshed by calculateLenAndIncl further down.
-        calculateStepLength()
-
         ' The input type decides which pair is derived: length and inclination, or the end point.
         ' This must match setInputsAndOutputs.
         If Me.getParameter(NameList.SECTION_INPUT_TYPE).getStringValue.Equals(NameList.LENGTH_AND_INCLINATION) Then
@@ -63,6 +59,10 @@ Public Class PipeSection
         Else
             calculateLenAndIncl()
         End If
+
+        ' This step reads the stored section length, which in the end-point input mode
+        ' calculateLenAndIncl has just refreshed.
+        calculateStepLength()
 
         setCalcDone()
     End Sub
@@ -315,11 +315,11 @@ Public Class PipeSection
 
     Public Function calcKc() As Double
         Dim env As OptionParameter = Me.getParameter(NameList.ENVIRONMENT_TYPE)
-        Dim envIndex As Integer
+        Dim envIndex As Integer = env.getIntegerValue
         Select Case envIndex
-            Case 0, 1   'Vacuum, air
+            Case 0, 1   'Sea, river
                 Return 0.58
-            Case 2  'Insulation
+            Case 2  'Air
                 Dim kew As Parameter = Me.getParameter(NameList.OUTSIDE_TEMPERATURE)
                 Return 7.000000000000001E-05 * kew.getModelValue(Unit.KELVIN, False) + 0.0245
             Case Else
