@@ -638,7 +638,7 @@ Namespace postprocessing
 
             sheet.Cells(rowColumn(0) + i + 1, rowColumn(1)).Value = c.Simulation_Time
             sheet.Cells(rowColumn(0) + i + 1, rowColumn(1) + 1).Value = c.Corrosion_Rate
-            sheet.Cells(rowColumn(0) + i + 1, rowColumn(1) + 2).Value = c.Super_Saturation
+            sheet.Cells(rowColumn(0) + i + 1, rowColumn(1) + 2).Value = c.PHValue
             sheet.Cells(rowColumn(0) + i + 1, rowColumn(1) + 3).Value = c.Porosity
         Next
 
