@@ -79,9 +79,8 @@ Public Class CompositionModel
     Public Overrides Sub calculating()
         Trace.WriteLine(String.Format(Messages.getTranslatedMsgDesc(Messages.TRACE_MODEL_CALCULATION_STARTED), NameList.MODEL_NAME_COMPOSITION), TraceEventType.Start.ToString)
         'starting calculating engine to calculate the value
-        calculate()
-        'After calculation, if the values are valid, trigger the event;
-        If isModelValid() Then
+        'After a calculation that did not fail, if the values are valid, trigger the event;
+        If calculate() AndAlso isModelValid() Then
             afterCalculation()
             mIsCalculationDone = True
             mState = ModelState.FINISHED
@@ -163,7 +162,7 @@ Public Class CompositionModel
             setTempConc(specNames(i), 0)
         Next
     End Sub
-    Public Sub calculate()
+    Public Function calculate() As Boolean
         Try
             initCal()
             Dim phOpt As String = PH_TYPE_OPTIONS(getParameter(NameList.PH_TYPE).getIntegerValue)
@@ -181,10 +180,12 @@ Public Class CompositionModel
                     mPH = get_pure_pH(False)
             End Select
             updateModelValue()
+            Return True
         Catch ex As Exception
             Trace.Write(edu.obrelia.zalbemex.modeling.globalresources.Messages.getTranslatedMsgDesc(edu.obrelia.zalbemex.modeling.globalresources.Messages.ERR_WATER_CHEMISTRY_CAL) & " " & ex.Message & " " & ex.StackTrace, TraceEventType.Error.ToString)
+            Return False
         End Try
-    End Sub
+    End Function
     Public Overrides Sub autoCalculate()
         Trace.WriteLine("INFO: In composition autoCalculate")
         setInputsAndOutputs()
