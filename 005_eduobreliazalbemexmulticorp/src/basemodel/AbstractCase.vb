@@ -231,9 +231,11 @@ Namespace basemodel
                 ' The case language parameter is used as an index into LANGUAGE_OPTIONS, so a
                 ' value outside that array throws.
                 language = NameList.LANGUAGE_OPTIONS(siLanguage)
-                ' The modified flag is cleared only after saveXmlTemp returns. If it throws, the
-                ' case stays modified and the next save writes again.
-                fileManager.saveXmlTemp(generateInputXMLDoc(), "")
+                ' The modified flag is cleared only after saveXmlTemp returns and, unless inTemp, the
+                ' archive is written. If either fails, the case stays modified and the next save
+                ' writes again.
+                fileManager.saveXmlTemp(generateInputXMLDoc(), newFileName)
+                If Not inTemp AndAlso Not fileManager.saveMCORP() Then Exit Sub
                 setModified(False)
                 Trace.WriteLine("Saved " + ModelName + " successfully to file " + fileManager.CaseName + NameList.MULTICORP_ARCHIVE_FILE_EXT, TraceEventType.Information.ToString)
             Else
